@@ -41,6 +41,19 @@ internal partial class CBaseFrame {
 	static public Filter m_Filter=null;
 	static public int PINSECTIONWH=22;
 
+	/// <summary>
+	/// bDockMany is true for a frame that docks on all four sides and false for a floating frame.
+	/// The leftover area starts at -4000, the mark MoveSection tests for "never computed".
+	/// </summary>
+	public CBaseFrame(bool bDockMany=true) {
+		m_bDockMany=bDockMany;
+		m_ppDockStacks=new DOCKSTACK[4];
+		m_ppRegDockStacks=new CArrayPtr[4];
+		m_ppPinSections=new CPinDOCKSECTION[4];
+		m_iForeignWndHW=new int[4];
+		m_rcLeftOver=new System.Drawing.Rectangle(-4000,-4000,0,0);
+	}
+
 
 	/// <summary>
 	/// Lays out a row of tabs along one edge of Ctrl, starting iBegin pixels in. Each tab gets text
@@ -276,7 +289,7 @@ internal partial class CBaseFrame {
 			if((int)subItem.Shortcut==iKey) {
 				// The native command ID is read through the parent menu's handle and position i.
 				// This is why the parent menu is passed down with each level.
-				int ret=Window32AndCst.GetMenuItemID(mParent.Handle.ToInt32(),i);
+				int ret=Window32AndCst.GetMenuItemID(mParent,i);
 				Window32AndCst.SendMessage(m_UserControl.Handle.ToInt32(),Window32AndCst.WM_COMMAND,ret,0);
 				return true;
 			}
@@ -1383,6 +1396,27 @@ internal partial class CBaseFrame {
 
 		}
 		
+	}
+	/// <summary>
+	/// Reads one toolbar entry in the order ToolBarDOCKSECTION.SaveBlock writes it: its title, its
+	/// place in the row, its floating rectangle (edges), visibility and type.
+	/// </summary>
+	public void LoadToolBarBlock(DFStatesIO pRegKey,CDockBlock pBlock) {
+		string szTitle=null;
+		int iVal=0;
+		int left=0,top=0,right=0,bottom=0;
+		if(pRegKey.GetStringValue("WINDOWTITLE",ref szTitle)==0) pBlock.sztitle=szTitle;
+		if(pRegKey.GetIntValue("DOCKLEFT",ref iVal)==0) pBlock.idockleft=iVal;
+		if(pRegKey.GetIntValue("DOCKTOP",ref iVal)==0) pBlock.idocktop=iVal;
+		if(pRegKey.GetIntValue("DOCKWIDTH",ref iVal)==0) pBlock.sizedock.Width=iVal;
+		if(pRegKey.GetIntValue("DOCKHEIGHT",ref iVal)==0) pBlock.sizedock.Height=iVal;
+		pRegKey.GetIntValue("LEFT",ref left);
+		pRegKey.GetIntValue("TOP",ref top);
+		pRegKey.GetIntValue("RIGHT",ref right);
+		pRegKey.GetIntValue("BOTTOM",ref bottom);
+		pBlock.prc=Rectangle.FromLTRB(left,top,right,bottom);
+		if(pRegKey.GetIntValue("VISIBLE",ref iVal)==0) pBlock.previsible=iVal!=0;
+		if(pRegKey.GetIntValue("FDTYPE",ref iVal)==0) pBlock.ifdtype=iVal;
 	}
 	/// <summary>
 	/// Rebuilds a split tree from LEFTBLOCK and RIGHTBLOCK children. A key with neither child is a

@@ -27,6 +27,46 @@ namespace SOLVETOR.DockFloatNet
                 this.ProcessMouseDown(e);
         }
 
+        /// <summary>
+        /// Starts a drag of the slider. It may move until the blocks or sections on either side
+        /// keep DOCKMINHW: within its block for a slider between two blocks, else between the
+        /// section's docked edge and the far side of the leftover area.
+        /// </summary>
+        internal void ProcessMouseDown(MouseEventArgs e)
+        {
+            Rectangle rc = new Rectangle();
+            CBaseFrame.GetWindowRect(this, ref rc);
+            m_rcCurrentTrack = m_pDockFrame.m_UserControl.RectangleToClient(rc);
+            Rectangle rcLimit = m_pDockFrame.m_rcLeftOver;
+            if(m_bMinor)
+                m_pDockBlock.GetBlockRect(m_pDockFrame, ref rcLimit);
+            else
+            {
+                bool bSide = true;
+                DOCKSECTION pSideSec;
+                DOCKSECTION pSec = GetDSFromSlider(ref bSide, out pSideSec);
+                if(pSec == null)
+                    return;
+                if(m_btDockStyle == DockFloatControl.IDW_DOCKBAR_LEFT || m_btDockStyle == DockFloatControl.IDW_DOCKBAR_TOP)
+                    rcLimit = Rectangle.FromLTRB(pSec.m_rc.Left, pSec.m_rc.Top, rcLimit.Right, rcLimit.Bottom);
+                else
+                    rcLimit = Rectangle.FromLTRB(rcLimit.Left, rcLimit.Top, pSec.m_rc.Right, pSec.m_rc.Bottom);
+            }
+            if(m_btDockStyle == DockFloatControl.IDW_DOCKBAR_LEFT || m_btDockStyle == DockFloatControl.IDW_DOCKBAR_RIGHT)
+            {
+                m_iLimitLT = rcLimit.Left + Window32AndCst.DOCKMINHW;
+                m_iLimitRB = rcLimit.Right - Window32AndCst.DOCKMINHW;
+            }
+            else
+            {
+                m_iLimitLT = rcLimit.Top + Window32AndCst.DOCKMINHW;
+                m_iLimitRB = rcLimit.Bottom - Window32AndCst.DOCKMINHW;
+            }
+            m_bLBDown = true;
+            this.Capture = true;
+            DrawFocusRect(false);
+        }
+
         protected override void OnMouseMove(MouseEventArgs e)
         {
             // Location is in the parent's client space. Converting it to screen and adding the

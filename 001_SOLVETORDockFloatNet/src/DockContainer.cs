@@ -35,7 +35,7 @@ namespace SOLVETOR.DockFloatNet
             }
                 String sAffectedProperty = string.Copy(e.AffectedProperty);
             if( sAffectedProperty.Equals("Parent") || sAffectedProperty.Equals("Visible") ) {
-                if( e.AffectedControl.Dock != DockStyle.None ) {
+                if( ((Control)e.AffectedComponent).Dock != DockStyle.None ) {
 
                     m_BaseFrame.Relayout();
 

@@ -65,6 +65,39 @@ namespace SOLVETOR.DockFloatNet
         }	
 
         /// <summary>
+        /// Lays the visible top items out in one row, each as wide as its text plus the gaps, as
+        /// one group for the layout.
+        /// </summary>
+        internal void RecheckTopItems()
+        {
+            CArrayPtr pList = m_pLayout.m_ButtonsInfoList;
+            pList.Reset();
+            m_pLayout.m_GroupsInfoList.Reset();
+            m_pLayout.m_fBiggestWidth = 0.0f;
+            GroupsInfo pGroup = new GroupsInfo();
+            float fPosition = 0.0f;
+            Graphics g = CreateGraphics();
+            foreach (MenuItem item in m_Menu.MenuItems)
+            {
+                if (!item.Visible)
+                    continue;
+                ButtonsInfo pInfo = new ButtonsInfo();
+                pInfo.m_Object = item;
+                pInfo.istyle = ToolBarButtonStyle.DropDownButton;
+                pInfo.fwidth = g.MeasureString(item.Text, CBaseFrame.m_MenuFont).Width + 2 * MenuItemEx.HGAP;
+                pInfo.iposition = fPosition;
+                fPosition += pInfo.fwidth;
+                if (pInfo.fwidth > m_pLayout.m_fBiggestWidth)
+                    m_pLayout.m_fBiggestWidth = pInfo.fwidth;
+                pList.AddTail(pInfo);
+                pGroup.buttons.AddTail(pInfo);
+            }
+            g.Dispose();
+            if (pGroup.buttons.GetCount() > 0)
+                m_pLayout.m_GroupsInfoList.AddTail(pGroup);
+        }
+
+        /// <summary>
         /// The cached dimensions are zeroed on entry, so the cached-value early returns below never
         /// fire and the size is always recomputed.
         /// </summary>

@@ -19,4 +19,6 @@ namespace SOLVETOR.DockFloatNet
 
         readonly DockFloat dfState = DockFloat.DockToNone;
     }
+
+    public delegate void DockFloatStyleChangeEventHandler(object sender, DockFloatStyleChangeEventArgs e);
 }

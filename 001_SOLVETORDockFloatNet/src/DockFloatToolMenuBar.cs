@@ -496,6 +496,46 @@ namespace SOLVETOR.DockFloatNet
         }
 
         /// <summary>
+        /// Puts the bar back in its saved row block, index 0 of the arrays. The block holds the
+        /// bar's place in the row, its floating rectangle and whether it was shown; a block saved
+        /// as empty held a floating bar, and stays as the row place the bar goes back to.
+        /// </summary>
+        internal void ToolMenuRestorePreState(int iDockStyle, CBaseFrame[] ppFrame,
+            CDockBlock[] ppBlock, int[] pPreStyle, int[] pSecIndex,
+            ref Point pLeftTop, ref Size pSize, bool bVisible)
+        {
+            CDockBlock pBlock = ppBlock[0];
+            if (pBlock.prc.Width > 0 && pBlock.prc.Height > 0)
+            {
+                m_ptPreFloating = pBlock.prc.Location;
+                m_sizePreFloating = pBlock.prc.Size;
+            }
+            pBlock.pfloatdockbar = this;
+            m_btCurDockStyle = (byte)pPreStyle[0];
+            m_pTmpContext.m_btDockStyle = m_btCurDockStyle;
+            m_ptLeftTopPos = new Point(pBlock.idockleft, pBlock.idocktop);
+            m_bScreen = false;
+            ((ToolBarDOCKSECTION)ppFrame[0].m_ppDockStacks[m_btCurDockStyle].m_DockSection.m_ppPtr[pSecIndex[0]]).setParent(ppFrame[0]);
+            m_DFInternal.InitDockSize();
+            if (pBlock.bregempty)
+            {
+                m_pPreDockFrame = ppFrame[0];
+                m_pPreBlock = pBlock;
+                m_iPreSecIndex = pSecIndex[0];
+                m_bShow = pBlock.previsible;
+                if (m_bShow)
+                    FloatAt(new Rectangle(m_ptPreFloating, m_sizePreFloating));
+                return;
+            }
+            m_pCurDockFrame = ppFrame[0];
+            m_iCurSecIndex = pSecIndex[0];
+            m_pCurBlock = pBlock;
+            m_bShow = false;
+            if (pBlock.previsible)
+                MyShow(true);
+        }
+
+        /// <summary>
         /// SelectDockFloat may change the requested style; section state is cleared before
         /// DockControlBar so the bar is placed afresh.
         /// </summary>

@@ -47,7 +47,7 @@ namespace SOLVETOR.DockFloatNet
 
 			if(s.Equals("Parent") || s.Equals("Visible"))
 			{
-				if(e.AffectedControl.Dock!=DockStyle.None )
+				if(((Control)e.AffectedComponent).Dock!=DockStyle.None )
 				{
 					baseFrame.Relayout();
 					baseFrame.AdjustLeftOver();

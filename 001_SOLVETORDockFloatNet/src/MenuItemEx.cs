@@ -1059,6 +1059,22 @@ namespace SOLVETOR.DockFloatNet
 			
 		}
 
+		/// <summary>
+		/// The text a menu shows for a shortcut, such as "Ctrl+Shift+D" or "F5".
+		/// </summary>
+		internal static string MapShortcutText(System.Windows.Forms.Shortcut shortcut)
+		{
+			Keys keys = (Keys)shortcut;
+			string s = "";
+			if((keys & Keys.Control) != 0) s += "Ctrl+";
+			if((keys & Keys.Shift) != 0) s += "Shift+";
+			if((keys & Keys.Alt) != 0) s += "Alt+";
+			Keys key = keys & Keys.KeyCode;
+			if(key >= Keys.D0 && key <= Keys.D9)
+				return s + (char)('0' + (key - Keys.D0));
+			return s + key.ToString();
+		}
+
 	}	
 	internal class SysMenuItemEx:MenuItemEx
 	{

@@ -12,6 +12,10 @@ namespace SOLVETOR.DockFloatNet
 		internal MenuItemEx	m_MenuItemEx;
 		internal Point		m_pointMouse;
 
+		public MenuPopup(Form owner) : base(owner)
+		{
+		}
+
 		#region Override function
 		/// <summary>
 		/// The raised border is drawn before the sub items, so the items paint on top of it.

@@ -31,11 +31,9 @@ namespace SOLVETOR.DockFloatNet
 		private int				m_iSide;
 		private Timer			m_Timer;
 
-		[DllImport("User32",CharSet=CharSet.Auto)]
-		public static extern int GetWindow(int hWnd, int iDir);
+		public static int GetWindow(int hWnd, int iDir) { return Window32AndCst.GetWindow(hWnd, iDir); }
 
-		[DllImport("user32", EntryPoint="ShowWindow")]
-		internal static extern int ShowWindow(int hWnd, int iStyle);
+		internal static int ShowWindow(int hWnd, int iStyle) { return Window32AndCst.ShowWindow(hWnd, iStyle); }
 		/// <summary>
 		/// Required designer variable.
 		/// </summary>

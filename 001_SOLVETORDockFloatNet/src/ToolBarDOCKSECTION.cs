@@ -346,6 +346,7 @@ namespace SOLVETOR.DockFloatNet
         /// </summary>
         public override bool AdjustBlock(CBaseFrame pFrame, CDockBlock pBlock, Rectangle pRC)
         {
+            bool bEmptyBlock = true;
             if(m_pDockState == pBlock)
             {
                 return true;
@@ -353,7 +354,6 @@ namespace SOLVETOR.DockFloatNet
             else
             {
                 CDockBlock pCurrent = m_pDockState;
-                bool bEmptyBlock = true;
                 while (pCurrent != null)
                 {
                     if (pCurrent.pfchild == null && pCurrent.pschild == null && !pCurrent.bempty)

@@ -1,0 +1,116 @@
+using System;
+using System.Drawing;
+using System.Windows.Forms;
+
+namespace SOLVETOR.DockFloatNet
+{
+	/// <summary>
+	/// A ToolBar that also hosts controls: each hosted control gets a button of its own, and the
+	/// control is kept over that button.
+	/// </summary>
+	public class ToolBarEx : ToolBar
+	{
+		private CArrayPtr m_CtrlButtonMaps = new CArrayPtr();
+		private DockFloatToolBar m_DFBar = null;
+
+		public ToolBarEx()
+		{
+		}
+
+		/// <summary>
+		/// Appends a button that stands for the control; the bar is laid out again when docked.
+		/// </summary>
+		public void Add(Control ctrl)
+		{
+			Add(ctrl, new ToolBarButton());
+			if(m_DFBar != null)
+				m_DFBar.Relayout();
+		}
+
+		internal void Add(Control ctrl, ToolBarButton button)
+		{
+			CtrlButtonMap map = new CtrlButtonMap();
+			map.ctrl = ctrl;
+			map.button = button;
+			m_CtrlButtonMaps.AddTail(map);
+			Add(button);
+			ctrl.Parent = this;
+			RepositionControls();
+		}
+
+		internal void Add(ToolBarButton button)
+		{
+			Buttons.Add(button);
+		}
+
+		/// <summary>
+		/// Takes the control and its button off the bar.
+		/// </summary>
+		public void Remove(Control ctrl)
+		{
+			for(int i = 0; i < m_CtrlButtonMaps.GetCount(); i++)
+			{
+				CtrlButtonMap map = (CtrlButtonMap)m_CtrlButtonMaps.m_ppPtr[i];
+				if(map.ctrl == ctrl)
+				{
+					m_CtrlButtonMaps.RemoveAt(i);
+					Buttons.Remove(map.button);
+					if(ctrl.Parent == this)
+						ctrl.Parent = null;
+					RepositionControls();
+					if(m_DFBar != null)
+						m_DFBar.Relayout();
+					return;
+				}
+			}
+		}
+
+		internal Control GetMapControl(ToolBarButton button)
+		{
+			for(int i = 0; i < m_CtrlButtonMaps.GetCount(); i++)
+			{
+				CtrlButtonMap map = (CtrlButtonMap)m_CtrlButtonMaps.m_ppPtr[i];
+				if(map.button == button)
+					return map.ctrl;
+			}
+			return null;
+		}
+
+		/// <summary>
+		/// Puts each control at its button's place, centred across the bar; a control whose button
+		/// is hidden is hidden too.
+		/// </summary>
+		internal void RepositionControls()
+		{
+			for(int i = 0; i < m_CtrlButtonMaps.GetCount(); i++)
+			{
+				CtrlButtonMap map = (CtrlButtonMap)m_CtrlButtonMaps.m_ppPtr[i];
+				if(map.ctrl.Parent != this)
+					continue;
+				Rectangle rc = map.button.Rectangle;
+				map.ctrl.Visible = map.button.Visible;
+				map.ctrl.Location = new Point(rc.Left, rc.Top + (rc.Height - map.ctrl.Height) / 2);
+				map.ctrl.BringToFront();
+			}
+		}
+
+		protected override void OnLayout(LayoutEventArgs levent)
+		{
+			base.OnLayout(levent);
+			RepositionControls();
+		}
+
+		internal void SetDFBar(DockFloatToolBar bar)
+		{
+			m_DFBar = bar;
+		}
+
+		/// <summary>
+		/// Raises ButtonClick for a button clicked on the overflow popup's copy of this bar.
+		/// </summary>
+		internal void fireEvent(object sender, ToolBarButtonClickEventArgs e)
+		{
+			OnButtonClick(e);
+		}
+	}
+}
