@@ -299,7 +299,8 @@ internal partial class CBaseFrame {
 	}
 	/// <summary>
 	/// Keyboard filter that forwards menu shortcuts typed while focus is in a docked window. It
-	/// always returns false, so the key message is never swallowed.
+	/// returns true only for a key that ran a menu item, so that key does not reach the window
+	/// as well; every other key message goes on.
 	/// </summary>
 	internal	bool HandleKeyInputFilter(ref Message m) {	
 		int msgID=m.Msg;
@@ -340,7 +341,7 @@ internal partial class CBaseFrame {
 					// Shortcut values are modifier bits plus the key code, so adding builds the
 					// same number that Menu.Shortcut holds.
 					iCtl+=iKey;
-					if(menu!=null) CheckMatchMenomic(menu,menu.MenuItems,iCtl);
+					if(menu!=null) return CheckMatchMenomic(menu,menu.MenuItems,iCtl);
 				}
 			}
 			return false;

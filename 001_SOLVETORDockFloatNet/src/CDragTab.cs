@@ -394,9 +394,7 @@ namespace SOLVETOR.DockFloatNet
         internal void ProcessMouseDown(MouseEventArgs e)
         {
             Point ptScreen = new Point(e.X, e.Y);
-            // The point is converted through the parent even though it is a client point of the
-            // strip itself, so the result is off by the strip's own offset in its parent.
-            ptScreen = this.Parent.PointToScreen(ptScreen);
+            ptScreen = this.PointToScreen(ptScreen);
 
             this.Capture = true;
             m_bPressed = true;

@@ -998,21 +998,23 @@ namespace SOLVETOR.DockFloatNet
 		internal void MyMove(Point pt)
 		{
 			byte btDockStyle = 255;
-			bool bInTab = m_pTmpContext.m_bInTab;
 			m_pTmpContext.m_bInTab = false;
 			Size sizeFloat = m_sizePreFloating;
 			if(sizeFloat.Width <= 0 || sizeFloat.Height <= 0)
 				sizeFloat = new Size(200, 200);
 			m_pTmpContext.m_pFrame = CanDock(pt, ref btDockStyle, ref m_sizeTmp);
-			if(m_pTmpContext.m_bInTab)
-				return;
-			m_pTmpContext.m_bInTab = bInTab;
 			Rectangle rcTrack;
 			if(m_pTmpContext.m_pFrame != null)
 				rcTrack = new Rectangle(m_pTmpContext.m_iX, m_pTmpContext.m_iY, m_sizeTmp.Width, m_sizeTmp.Height);
 			else if(CanFloat && m_iXWidth > 0 && m_iYHeight > 0)
+			{
+				// The grab point keeps its place in the frame, which stays grabbable in the work area.
 				rcTrack = new Rectangle(pt.X - sizeFloat.Width * m_iXRelative / m_iXWidth,
 					pt.Y - sizeFloat.Height * m_iYRelative / m_iYHeight, sizeFloat.Width, sizeFloat.Height);
+				Rectangle rcWork = CBaseFrame.m_rcWorkArea;
+				rcTrack.Y = Math.Max(rcWork.Top, Math.Min(rcTrack.Y, rcWork.Bottom - 15));
+				rcTrack.X = Math.Max(rcWork.Left + 15 - rcTrack.Width, Math.Min(rcTrack.X, rcWork.Right - 15));
+			}
 			else
 				rcTrack = m_pTmpContext.m_rcWindow;
 			m_rcCurrentTrack = rcTrack;
