@@ -440,6 +440,7 @@ namespace SOLVETOR.DockFloatNet
 						m_pCurBlock = null;
 						m_iCurSecIndex = -1;
 						m_btCurDockStyle = btStyle;
+						m_ptLeftTopPos = new Point(0, 0);
 						m_DFInternal.InitDockSize();
 						DockControlBar();
 					}
@@ -572,6 +573,12 @@ namespace SOLVETOR.DockFloatNet
 			{
 				ToolBarDOCKSECTION pSec = (ToolBarDOCKSECTION)m_pCurDockFrame.m_ppDockStacks[m_btCurDockStyle].m_DockSection.m_ppPtr[m_iCurSecIndex];
 				pSec.CreateNewLink(this, pRef.m_pCurBlock, btSide);
+				// In the row, just after the reference, or where it starts.
+				m_ptLeftTopPos = pRef.Location;
+				if(btSide == IDW_DOCKBAR_RIGHT)
+					m_ptLeftTopPos.X = pRef.Right;
+				else if(btSide == IDW_DOCKBAR_BOTTOM)
+					m_ptLeftTopPos.Y = pRef.Bottom;
 			}
 			DockControlBar();
 		}
@@ -604,6 +611,7 @@ namespace SOLVETOR.DockFloatNet
 			DOCKSECTION pSection;
 			m_pCurDockFrame.DockControlBar(this, out pSection);
 			HideOrShow(true);
+			m_DFInternal.RelayoutDragLabel(m_btCurDockStyle);
 			OnSize();
 		}
 
@@ -668,10 +676,16 @@ namespace SOLVETOR.DockFloatNet
 			}
 			if(m_pCurBlock != null && m_iCurSecIndex >= 0)
 			{
-				if(!m_pCurBlock.bempty && m_bShow)
+				if(!m_pCurBlock.bempty && m_bShow && m_pCurBlock.pfloatdockbar == this)
 					pOld.RemoveDockBar(this, pNewFrame);
-				else if(pNewFrame == pOld)
-					pOld.PermRemove(this);
+				else
+				{
+					// A tab not shown leaves the tab strip; the tab shown stays.
+					if(m_pCurBlock.pdragtab != null && m_pCurBlock.pdragtab.InTabs(this))
+						m_pCurBlock.RemoveFromTab(this);
+					if(pNewFrame == pOld)
+						pOld.PermRemove(this);
+				}
 			}
 			else if(!pOld.m_bDockMany && !m_bGeneric)
 				pOld.RemoveDockBar(this, pNewFrame);
@@ -1094,8 +1108,7 @@ namespace SOLVETOR.DockFloatNet
 						m_btCurDockStyle = btStyle;
 						m_pTmpContext.m_btDockStyle = btStyle;
 						m_DFInternal.InitDockSize();
-						((DockFloatToolMenuBar)this).m_bScreen = true;
-						m_ptLeftTopPos = m_rcCurrentTrack.Location;
+						m_ptLeftTopPos = ((ToolBarDOCKSECTION)pSec).m_hWnd.PointToClient(m_rcCurrentTrack.Location);
 						((ToolBarDOCKSECTION)pSec).CreateNewLink(this, m_rcCurrentTrack.Location);
 						m_iCurSecIndex = pFrame.GetSecIndex(btStyle, pSec);
 						DockControlBar();
@@ -1104,6 +1117,7 @@ namespace SOLVETOR.DockFloatNet
 				else
 				{
 					int iSecIndex = pContext.m_bNewSec ? pContext.m_iSecIndex : -1;
+					m_ptLeftTopPos = pFrame.m_UserControl.PointToClient(m_rcCurrentTrack.Location);
 					Leave(pFrame);
 					m_pCurDockFrame = pFrame;
 					m_btCurDockStyle = btStyle;
@@ -1317,7 +1331,7 @@ namespace SOLVETOR.DockFloatNet
 		internal void OnSize()
 		{
 			PerformLayout();
-			if(m_DragLabel != null)
+			if(m_DragLabel != null && m_bGeneric)
 				m_DragLabel.OnCloseAreaChanged();
 			if(m_pCurBlock != null && m_pCurBlock.pdragtab != null && m_pCurBlock.pdragtab.Parent == this)
 				m_pCurBlock.pdragtab.Relayout();
@@ -1379,7 +1393,8 @@ namespace SOLVETOR.DockFloatNet
 		/// </summary>
 		internal void WindowInitDockSize()
 		{
-			if(!m_bFloating && m_pCurDockFrame != null && m_bShow && Width > 0 && Height > 0)
+			if(!m_bFloating && m_pCurBlock != null && m_pCurBlock.pfloatdockbar == this && !m_pCurBlock.bempty
+				&& m_bShow && Width > 0 && Height > 0)
 			{
 				if(DockTopBottom(m_btCurDockStyle))
 					m_sizeNewDock.Height = Height;

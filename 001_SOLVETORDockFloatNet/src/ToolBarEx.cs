@@ -15,6 +15,23 @@ namespace SOLVETOR.DockFloatNet
 
 		public ToolBarEx()
 		{
+			AutoSize = false;
+		}
+
+		/// <summary>
+		/// A bar that fills its panel keeps the panel's size. The ToolBar also sizes itself to its
+		/// rows after each layout; letting both win would resize it without end.
+		/// </summary>
+		protected override void SetBoundsCore(int x, int y, int width, int height, BoundsSpecified specified)
+		{
+			if(Dock == DockStyle.Fill && Parent != null)
+			{
+				x = 0;
+				y = 0;
+				width = Parent.ClientSize.Width;
+				height = Parent.ClientSize.Height;
+			}
+			base.SetBoundsCore(x, y, width, height, specified);
 		}
 
 		/// <summary>
@@ -88,9 +105,11 @@ namespace SOLVETOR.DockFloatNet
 				if(map.ctrl.Parent != this)
 					continue;
 				Rectangle rc = map.button.Rectangle;
+				Point pt = new Point(rc.Left, rc.Top + (rc.Height - map.ctrl.Height) / 2);
 				map.ctrl.Visible = map.button.Visible;
-				map.ctrl.Location = new Point(rc.Left, rc.Top + (rc.Height - map.ctrl.Height) / 2);
-				map.ctrl.BringToFront();
+				// Moving a control lays the bar out again, so only a real move is made.
+				if(map.ctrl.Location != pt)
+					map.ctrl.Location = pt;
 			}
 		}
 
