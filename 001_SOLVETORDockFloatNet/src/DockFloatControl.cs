@@ -424,7 +424,8 @@ namespace SOLVETOR.DockFloatNet
 			if(m_pDockSite == null || m_pDockSite.m_UserControl == null || m_pCurDockFrame != null)
 				return;
 			bool bShow = m_bShow;
-			if(!RestoreLayout())
+			bool bRestored = RestoreLayout();
+			if(!bRestored)
 			{
 				DockFloatControl pRef = m_pLayoutRef;
 				bool bRefPlaced = pRef != null && pRef.m_pCurDockFrame != null && pRef.m_pCurBlock != null && pRef.m_bShow;
@@ -454,10 +455,11 @@ namespace SOLVETOR.DockFloatNet
 				}
 			}
 			FireStyleChange();
-			if(m_bShow)
+			// A panel hidden before it was placed stays hidden, in its place.
+			if(!bRestored && !bShow)
+				MyShow(false);
+			else if(m_bShow)
 				FireHideOrShow(true);
-			else if(bShow && m_iPinStyle != Window32AndCst.NOFIXEDPIN)
-				MyShow(true);
 		}
 
 		#endregion
@@ -1217,14 +1219,16 @@ namespace SOLVETOR.DockFloatNet
 				CBaseFrame pDockFrame = m_pPreDockFrame;
 				CDockBlock pDockBlock = m_pPreBlock;
 				int iSecIndex = m_iPreSecIndex;
-				byte btStyle = SelectDockFloat((byte)(m_DockFloatStyle <= DockFloat.DOCK_BOTTOM ? m_DockFloatStyle : DockFloat.DOCK_LEFT));
-				if(iStyle >= 0 && pDockFrame.m_bDockMany)
+				bool bBack = iStyle >= 0 && pDockFrame.m_bDockMany;
+				byte btStyle = bBack ? (byte)iStyle : SelectDockFloat((byte)(m_DockFloatStyle <= DockFloat.DOCK_BOTTOM ? m_DockFloatStyle : DockFloat.DOCK_LEFT));
+				if(!DockableSide(btStyle))
+					return;
+				if(bBack)
 				{
 					m_pPreBlock = null;
 					Leave(pDockFrame);
 					m_pCurBlock = pDockBlock;
 					m_iCurSecIndex = iSecIndex;
-					btStyle = (byte)iStyle;
 				}
 				else
 					Leave(m_pDockSite);
