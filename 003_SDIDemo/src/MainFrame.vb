@@ -135,16 +135,16 @@ Partial Public Class MainFrame
     End Sub
 
     Private Sub enableDebugFloat_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles enableDebugFloat.Click
-        ' disable float from docking
+        ' enable float from docking
         If Not m_DFDebug Is Nothing Then
-            m_DFDebug.CanFloat = False
+            m_DFDebug.CanFloat = True
         End If
     End Sub
 
     Private Sub disabelDebugFloat_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles disabelDebugFloat.Click
-        ' enable float from docking
+        ' disable float from docking
         If Not m_DFDebug Is Nothing Then
-            m_DFDebug.CanFloat = True
+            m_DFDebug.CanFloat = False
         End If
     End Sub
 
