@@ -1181,6 +1181,13 @@ namespace SOLVETOR.DockFloatNet
 				}
 			}
 			FireStyleChange();
+			// A bar moves to other windows while it is dragged; the new one takes the mouse back.
+			if(DragLabel.m_bPressed && m_DragLabel != null)
+			{
+				Application.DoEvents();
+				m_DragLabel.Capture = false;
+				m_DragLabel.Capture = true;
+			}
 		}
 
 		/// <summary>

@@ -35,10 +35,16 @@ namespace SOLVETOR.DockFloatNet
 		}
 
 		/// <summary>
-		/// Appends a button that stands for the control; the bar is laid out again when docked.
+		/// Appends a button that stands for the control, unless the control is on the bar
+		/// already; the bar is laid out again.
 		/// </summary>
 		public void Add(Control ctrl)
 		{
+			for(int i = 0; i < m_CtrlButtonMaps.GetCount(); i++)
+			{
+				if(((CtrlButtonMap)m_CtrlButtonMaps.m_ppPtr[i]).ctrl == ctrl)
+					return;
+			}
 			Add(ctrl, new ToolBarButton());
 			if(m_DFBar != null)
 				m_DFBar.Relayout();
