@@ -658,6 +658,9 @@ namespace SOLVETOR.DockFloatNet
 		/// </summary>
 		private void Leave(CBaseFrame pNewFrame)
 		{
+			// Docking elsewhere in the frame it left before, the panel gives that place up.
+			if(pNewFrame != null && pNewFrame == m_pPreDockFrame && m_pPreBlock != null)
+				DropPreBlock();
 			if(m_iPinStyle == Window32AndCst.NOFIXEDPIN)
 			{
 				if(m_pDockSite.m_pPinPopupFrame != null && m_pDockSite.m_pPinPopupFrame.m_pBar == this)
@@ -717,6 +720,8 @@ namespace SOLVETOR.DockFloatNet
 			if(iStyle >= 0)
 			{
 				m_pCurBlock = m_pPreBlock;
+				m_iCurSecIndex = m_iPreSecIndex;
+				m_btCurDockStyle = (byte)iStyle;
 				m_pPreDockFrame.PermRemove(m_pPreBlock, this, null, (byte)iStyle, m_iPreSecIndex);
 			}
 			m_pCurBlock = pCur;

@@ -125,9 +125,14 @@ namespace SOLVETOR.DockFloatNet
 			RepositionControls();
 		}
 
+		/// <summary>
+		/// The buttons keep the size they have when the bar goes on a dock bar, fixed, so that
+		/// showing a hidden button later gives every button that same size again.
+		/// </summary>
 		internal void SetDFBar(DockFloatToolBar bar)
 		{
 			m_DFBar = bar;
+			ButtonSize = ButtonSize;
 		}
 
 		/// <summary>
