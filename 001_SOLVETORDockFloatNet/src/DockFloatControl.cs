@@ -125,6 +125,16 @@ namespace SOLVETOR.DockFloatNet
 			base.Dispose(disposing);
 		}
 
+		/// <summary>
+		/// A panel not placed yet takes the size it is given as its docked width and height.
+		/// </summary>
+		protected override void OnSizeChanged(EventArgs e)
+		{
+			base.OnSizeChanged(e);
+			if(m_pCurDockFrame == null && Width > 0 && Height > 0)
+				m_sizeNewDock = Size;
+		}
+
 		internal virtual void AddDragLabel()
 		{
 			m_DragLabel = new DragLabel();

@@ -49,9 +49,9 @@ Partial Public Class MainFrame
     Private Sub MainFrame_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
 
         If m_bRegistry Then
-            LoadStatesFromRegistry("MYVBMDITest", Registry.LocalMachine)
+            SaveStatesToRegistry("MYVBMDITest", Registry.LocalMachine)
         Else
-            LoadStatesFromFile("MYVBMDITest.txt")
+            SaveStatesToFile("MYVBMDITest.txt")
         End If
     End Sub
 
