@@ -396,6 +396,9 @@ namespace SOLVETOR.DockFloatNet
             Point ptScreen = new Point(e.X, e.Y);
             ptScreen = this.PointToScreen(ptScreen);
 
+            // Bringing the clicked tab's panel forward may have hidden the window the press was
+            // captured in, so the capture is taken anew.
+            this.Capture = false;
             this.Capture = true;
             m_bPressed = true;
             OnMousePressed(ptScreen);

@@ -20,18 +20,31 @@ namespace SOLVETOR.DockFloatNet
 
 		/// <summary>
 		/// A bar that fills its panel keeps the panel's size. The ToolBar also sizes itself to its
-		/// rows after each layout; letting both win would resize it without end.
+		/// rows after each layout; letting both win would resize it without end. Where the ToolBar
+		/// sets its buttons in from its edges, the bar reaches out by that much past each edge of
+		/// the panel, so that its buttons fill the panel as the dock bar's sizes count them.
 		/// </summary>
 		protected override void SetBoundsCore(int x, int y, int width, int height, BoundsSpecified specified)
 		{
 			if(Dock == DockStyle.Fill && Parent != null)
 			{
-				x = 0;
-				y = 0;
-				width = Parent.ClientSize.Width;
-				height = Parent.ClientSize.Height;
+				Point ptIndent = Point.Empty;
+				foreach(ToolBarButton button in Buttons)
+				{
+					if(button.Visible && button.Rectangle.Width > 0)
+					{
+						ptIndent = button.Rectangle.Location;
+						break;
+					}
+				}
+				x = -ptIndent.X;
+				y = -ptIndent.Y;
+				width = Parent.ClientSize.Width + 2 * ptIndent.X;
+				height = Parent.ClientSize.Height + 2 * ptIndent.Y;
 			}
 			base.SetBoundsCore(x, y, width, height, specified);
+			// The buttons are laid out anew for the new size only after the bar's own layout.
+			RepositionControls();
 		}
 
 		/// <summary>
