@@ -805,7 +805,7 @@ namespace SOLVETOR.DockFloatNet
                         childKey_Section.Save(pRegKey, "RIGHT", ppInfo[i].m_sizeFloating.Width);
                         childKey_Section.Save(pRegKey, "BOTTOM", ppInfo[i].m_sizeFloating.Height);
                         childKey_Section.Save(pRegKey, "FORMLEFTTOP", ppInfo[i].m_iFormLeftTop);
-                        childKey_Section.Save(pRegKey, "FROMWIDTHHEIGHT", ppInfo[i].m_iFormWH);
+                        childKey_Section.Save(pRegKey, "FORMWIDTHHEIGHT", ppInfo[i].m_iFormWH);
                     }
                 }
             }

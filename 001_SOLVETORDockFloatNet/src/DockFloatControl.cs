@@ -553,6 +553,15 @@ namespace SOLVETOR.DockFloatNet
 			}
 			else if(bVisible)
 				MyShow(true);
+			else if((iDockStyle & Window32AndCst.FDINTABMASK) != 0)
+			{
+				// A tab behind the one shown goes back into the strip, and the one shown stays in
+				// front.
+				DockFloatControl pFront = m_pCurBlock.bempty ? null : m_pCurBlock.pfloatdockbar;
+				MyShow(true);
+				if(pFront != null && pFront != this && m_pCurBlock.pdragtab != null)
+					m_pCurBlock.pdragtab.SelectBarActivate(pFront);
+			}
 			if((iDockStyle & Window32AndCst.DOCKFLOATFORMMASK) == 0)
 			{
 				CurrentType = ControlType.MdiThis;
@@ -659,6 +668,8 @@ namespace SOLVETOR.DockFloatNet
 				m_DFInternal.RefreshFloatingSize();
 				pFrame.m_UserControl.Bounds = new Rectangle(rc.Location, m_sizePreFloating);
 				pFrame.m_UserControl.Visible = true;
+				// A drag goes on from the frame as laid out.
+				m_rcCurrentTrack = pFrame.m_UserControl.Bounds;
 			}
 		}
 

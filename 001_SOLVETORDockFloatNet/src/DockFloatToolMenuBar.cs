@@ -374,6 +374,7 @@ namespace SOLVETOR.DockFloatNet
             if (m_bFloating && Parent != null) 
             {
                 Parent.Bounds = m_rcCurrentTrack;
+                m_ptPreFloating = m_rcCurrentTrack.Location;
             }
             // A floating bar has its custom button width reset. A docked bar keeps its position
             // along the edge only, so a later re-dock keeps it in line.

@@ -103,7 +103,8 @@ namespace SOLVETOR.DockFloatNet
         }
         public override int ReadVersion(String sVer, ref int iver, String extraInfo)
         {
-            return 0;
+            // The version is under the value name extraInfo, where WriteVersion puts it.
+            return GetIntValue(extraInfo, ref iver);
         }
     }
 }

@@ -1,4 +1,5 @@
 using System;
+using System.Drawing;
 using System.IO;
 using System.Reflection;
 using System.Windows.Forms;
@@ -18,7 +19,10 @@ namespace DockFloatTests
 			return dir;
 		}
 
-		public static void Run(string dir, CrossAppDomainDelegate body)
+		/// <summary>
+		/// arg, if given, is what Arg gives the body.
+		/// </summary>
+		public static void Run(string dir, CrossAppDomainDelegate body, string arg = null)
 		{
 			AppDomain domain = AppDomain.CreateDomain("run", null, AppDomain.CurrentDomain.SetupInformation);
 			string old = Environment.CurrentDirectory;
@@ -26,6 +30,7 @@ namespace DockFloatTests
 			try
 			{
 				domain.SetData("body", body);
+				domain.SetData("arg", arg);
 				domain.DoCallBack(Guarded);
 				string error = (string)domain.GetData("error");
 				if(error != null)
@@ -36,6 +41,11 @@ namespace DockFloatTests
 				Environment.CurrentDirectory = old;
 				AppDomain.Unload(domain);
 			}
+		}
+
+		public static string Arg
+		{
+			get { return (string)AppDomain.CurrentDomain.GetData("arg"); }
 		}
 
 		private static void Guarded()
@@ -104,6 +114,22 @@ namespace DockFloatTests
 			MethodInfo m = typeof(Control).GetMethod(handler, BindingFlags.Instance | BindingFlags.NonPublic);
 			m.Invoke(c, new object[] { new MouseEventArgs(MouseButtons.Left, 1, x, y, 0) });
 			Pump();
+		}
+
+		/// <summary>
+		/// Presses the left button at a client point of a control, moves in ten steps to a screen
+		/// point and lets go there, as a user's drag.
+		/// </summary>
+		public static void Drag(Control c, Point start, Point target)
+		{
+			Point from = c.PointToScreen(start), p = start;
+			Mouse(c, "OnMouseDown", start.X, start.Y);
+			for(int i = 1; i <= 10; i++)
+			{
+				p = c.PointToClient(new Point(from.X + (target.X - from.X) * i / 10, from.Y + (target.Y - from.Y) * i / 10));
+				Mouse(c, "OnMouseMove", p.X, p.Y);
+			}
+			Mouse(c, "OnMouseUp", p.X, p.Y);
 		}
 
 		/// <summary>
