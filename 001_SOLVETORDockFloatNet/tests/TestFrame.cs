@@ -23,7 +23,7 @@ namespace DockFloatTests
 		public DockFloatControl Debug, Output, Watch, Browser, Tasks, Notes;
 		public DockFloatToolBar Bar;
 		public MenuItem DebugItem;
-		public int Clicked = -1;
+		public ToolBarButton Clicked;
 
 		public TestFrame()
 		{
@@ -62,7 +62,7 @@ namespace DockFloatTests
 			ToolBarEx toolBar = new ToolBarEx();
 			for(int i = 0; i < 5; i++)
 				toolBar.Buttons.Add("");
-			toolBar.ButtonClick += delegate(object s, ToolBarButtonClickEventArgs e) { Clicked = toolBar.Buttons.IndexOf(e.Button); };
+			toolBar.ButtonClick += delegate(object s, ToolBarButtonClickEventArgs e) { Clicked = e.Button; };
 			Bar = new DockFloatToolBar();
 			Bar.ToolBar = toolBar;
 			Bar.Token = Bar.Text = "Bar";
