@@ -82,6 +82,8 @@ namespace DockFloatTests
 			Gui.Drag(strip, new Point((tab.m_iBegin + tab.m_iEnd) / 2, 5), f.PointToScreen(new Point(f.ClientSize.Width / 2, f.ClientSize.Height / 3)));
 			Rectangle free = f.RectangleToScreen(DockFrame.baseFrame.m_rcLeftOver);
 			Gui.Drag(f.Bar.m_DragLabel, new Point(5, 5), new Point(free.Left + free.Width / 2, free.Bottom - 40));
+			Control slider = ((DOCKSECTION)DockFrame.baseFrame.m_ppDockStacks[DockFloatControl.IDW_DOCKBAR_BOTTOM].m_DockSection.m_ppPtr[0]).m_pSliderWnd;
+			Gui.Drag(slider, new Point(slider.Width / 2, 2), slider.PointToScreen(new Point(slider.Width / 2, -38)));
 			f.Save(Gui.Arg.Split(':')[0]);
 			File.WriteAllText("saved.txt", Describe(f));
 			f.Close();
@@ -105,6 +107,7 @@ namespace DockFloatTests
 			Assert.Contains("Watch Dock_Right shown=False floats=False", saved);
 			Assert.Contains("MdiThis {X=20,Y=30,Width=250,Height=200}", saved);
 			Assert.Contains("Tasks DOCK_TAB", saved);
+			Assert.Contains(",Width=690,Height=160}", saved);
 			Assert.Equal(saved, File.ReadAllText(Path.Combine(dir, "loaded.txt")));
 		}
 
