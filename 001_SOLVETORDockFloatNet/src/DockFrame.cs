@@ -80,6 +80,20 @@ namespace SOLVETOR.DockFloatNet
 			base.OnDeactivate (e);
 		}
 
+		/// <summary>
+		/// Floating frames made while the frame loaded are owned by it and stay above it, as owned
+		/// windows do.
+		/// </summary>
+		protected override void OnShown(EventArgs e)
+		{
+			base.OnShown(e);
+			foreach(Form owned in OwnedForms)
+			{
+				if(owned.Visible)
+					owned.BringToFront();
+			}
+		}
+
 		protected override void OnResize(EventArgs e)
 		{
 			base.OnResize (e);
