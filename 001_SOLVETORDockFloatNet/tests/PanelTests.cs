@@ -11,6 +11,28 @@ namespace DockFloatTests
 	public class PanelTests
 	{
 		[Fact]
+		public void SetInitialLayoutDocksOnEachSideAndTabsWithTheReference()
+		{
+			Gui.Run(Gui.NewDir(), () =>
+			{
+				TestFrame f = Gui.Start<TestFrame>();
+				Rectangle free = DockFrame.baseFrame.m_rcLeftOver;
+				Assert.Equal(free.Left - Window32AndCst.SLIDER_WND_HW, f.Debug.Right);
+				Assert.Equal(free.Top - Window32AndCst.SLIDER_WND_HW, f.Output.Bottom);
+				Assert.Equal(free.Right + Window32AndCst.SLIDER_WND_HW, f.Watch.Left);
+				Assert.Equal(free.Bottom + Window32AndCst.SLIDER_WND_HW, f.Tasks.Top);
+				Assert.Equal(120, f.Debug.Width);
+				Assert.Equal(120, f.Output.Height);
+				Assert.Same(f.Browser.m_pCurBlock, f.Tasks.m_pCurBlock);
+				Assert.Equal(2, f.Tasks.m_pCurBlock.pdragtab.m_Tabs.GetCount());
+				Assert.True(f.Tasks.Visible && !f.Browser.Visible);
+				Assert.Equal(DockFloat.Floating, f.Notes.DockFloatStyle);
+				Assert.Equal(new Point(300, 200), f.Notes.TopLevelControl.Location);
+				f.Close();
+			});
+		}
+
+		[Fact]
 		public void AHiddenFloatingOrTabbedPanelComesBackWhereItWas()
 		{
 			Gui.Run(Gui.NewDir(), () =>
