@@ -365,17 +365,25 @@ namespace SOLVETOR.DockFloatNet
 					m_iFormY = m_Form.Top;
 					m_iFormW = m_Form.Width;
 					m_iFormH = m_Form.Height;
-					if(m_Content != null)
-					{
-						m_Content.Parent = this;
-						m_Content.BringToFront();
-					}
-					m_Form.Dispose();
-					m_Form = null;
-					m_bFormVisible = false;
+					CloseForm();
 					MyShow(true);
 				}
 			}
+		}
+
+		/// <summary>
+		/// Brings the content back from the MDI form into the panel and closes the form.
+		/// </summary>
+		private void CloseForm()
+		{
+			if(m_Content != null)
+			{
+				m_Content.Parent = this;
+				m_Content.BringToFront();
+			}
+			m_Form.Dispose();
+			m_Form = null;
+			m_bFormVisible = false;
 		}
 
 		public void ReFloat()
@@ -396,16 +404,7 @@ namespace SOLVETOR.DockFloatNet
 		public void ClearLayout()
 		{
 			if(m_Form != null)
-			{
-				if(m_Content != null)
-				{
-					m_Content.Parent = this;
-					m_Content.BringToFront();
-				}
-				m_Form.Dispose();
-				m_Form = null;
-				m_bFormVisible = false;
-			}
+				CloseForm();
 			Leave(null);
 			if(m_pPreDockFrame != null && m_pPreBlock != null && m_pPreDockFrame.m_bDockMany)
 				DropPreBlock();
@@ -693,13 +692,7 @@ namespace SOLVETOR.DockFloatNet
 			CBaseFrame pOld = m_pCurDockFrame;
 			if(pOld == null)
 				return;
-			if(m_bFloating && pOld.m_UserControl != null)
-			{
-				Rectangle rc = new Rectangle();
-				CBaseFrame.GetWindowRect(pOld.m_UserControl, ref rc);
-				m_ptPreFloating = rc.Location;
-				m_sizePreFloating = rc.Size;
-			}
+			KeepFloatingPlace();
 			if(m_pCurBlock != null && m_iCurSecIndex >= 0)
 			{
 				if(!m_pCurBlock.bempty && m_bShow && m_pCurBlock.pfloatdockbar == this)
@@ -727,6 +720,20 @@ namespace SOLVETOR.DockFloatNet
 			m_pCurBlock = null;
 			m_iCurSecIndex = -1;
 			m_bFloating = false;
+		}
+
+		/// <summary>
+		/// A floating panel keeps its frame's place, to float there again.
+		/// </summary>
+		private void KeepFloatingPlace()
+		{
+			if(m_bFloating && m_pCurDockFrame != null && m_pCurDockFrame.m_UserControl != null)
+			{
+				Rectangle rc = new Rectangle();
+				CBaseFrame.GetWindowRect(m_pCurDockFrame.m_UserControl, ref rc);
+				m_ptPreFloating = rc.Location;
+				m_sizePreFloating = rc.Size;
+			}
 		}
 
 		/// <summary>
@@ -862,13 +869,7 @@ namespace SOLVETOR.DockFloatNet
 			else
 			{
 				bool bFloating = m_bFloating;
-				if(bFloating && m_pCurDockFrame.m_UserControl != null)
-				{
-					Rectangle rc = new Rectangle();
-					CBaseFrame.GetWindowRect(m_pCurDockFrame.m_UserControl, ref rc);
-					m_ptPreFloating = rc.Location;
-					m_sizePreFloating = rc.Size;
-				}
+				KeepFloatingPlace();
 				if(m_pCurBlock != null && !m_pCurBlock.bempty)
 					m_pCurDockFrame.RemoveDockBar(this, null);
 				else if(!m_bGeneric && bFloating)
