@@ -1051,9 +1051,12 @@ namespace SOLVETOR.DockFloatNet
 				rcTrack = new Rectangle(m_pTmpContext.m_iX, m_pTmpContext.m_iY, m_sizeTmp.Width, m_sizeTmp.Height);
 			else if(CanFloat && m_iXWidth > 0 && m_iYHeight > 0)
 			{
-				// The grab point keeps its place in the frame, which stays grabbable in the work area.
-				rcTrack = new Rectangle(pt.X - sizeFloat.Width * m_iXRelative / m_iXWidth,
-					pt.Y - sizeFloat.Height * m_iYRelative / m_iYHeight, sizeFloat.Width, sizeFloat.Height);
+				// The grab point keeps its place in the frame, which stays grabbable in the work area;
+				// a caption taken from its dock place keeps its height on the frame's caption, inside
+				// the border, so the frame let go there takes the next press on its caption.
+				int iY = !m_bFloating && m_iDragClickFlag == Window32AndCst.DRAGONBLOCK
+					? CBaseFrame.m_sizeFrameBorder.Height + m_iYRelative : sizeFloat.Height * m_iYRelative / m_iYHeight;
+				rcTrack = new Rectangle(pt.X - sizeFloat.Width * m_iXRelative / m_iXWidth, pt.Y - iY, sizeFloat.Width, sizeFloat.Height);
 				Rectangle rcWork = CBaseFrame.m_rcWorkArea;
 				rcTrack.Y = Math.Max(rcWork.Top, Math.Min(rcTrack.Y, rcWork.Bottom - 15));
 				rcTrack.X = Math.Max(rcWork.Left + 15 - rcTrack.Width, Math.Min(rcTrack.X, rcWork.Right - 15));

@@ -133,6 +133,17 @@ namespace DockFloatTests
 		}
 
 		/// <summary>
+		/// The control that a press at a screen point of a window goes to: the deepest one shown there.
+		/// </summary>
+		public static Control At(Control window, Point screen)
+		{
+			Control c = window;
+			for(Control child = c; child != null; child = c.GetChildAtPoint(c.PointToClient(screen), GetChildAtPointSkip.Invisible))
+				c = child;
+			return c;
+		}
+
+		/// <summary>
 		/// Clicks a menu item of the frame, named by its field.
 		/// </summary>
 		public static MenuItem Click(object frame, string item)

@@ -48,7 +48,9 @@ namespace DockFloatTests
 				Assert.True(f.Debug.TopLevelControl != f && f.Debug.TopLevelControl.Bounds.Contains(drop));
 				Assert.Equal(1, changes);
 
-				Gui.Drag(f.Debug.m_DragLabel, new Point(20, 5), Free(f, 97, 50));
+				// Pressed again where it was let go, the frame's caption takes it to an edge.
+				Control caption = Gui.At(f.Debug.TopLevelControl, drop);
+				Gui.Drag(caption, caption.PointToClient(drop), Free(f, 97, 50));
 				Assert.Equal(DockFloat.Right, f.Debug.DockFloatStyle);
 				Assert.Same(f, f.Debug.TopLevelControl);
 
