@@ -641,7 +641,7 @@ internal partial class CBaseFrame {
 							pDockStyle[1]=dockStyle; pSecIndex[1]=iIndex;
 							ppBlock[1]=block; ppFrame[1]=this;
 						}
-						FindWindowFromMiniFrames(pBar,szWindow,ppBlock,pDockStyle,pSecIndex,ppFrame,ref dwMisc);
+						FindWindowFromMiniFrames(pBar,szWindow,ppBlock,pDockStyle,pSecIndex,ppFrame,ref dwMisc,pPersistInfo);
 						int ret=dwMisc&Window32AndCst.FDVISIBLEMASK;
 						if(ret!=0) return true;
 						else return false;
@@ -662,7 +662,7 @@ internal partial class CBaseFrame {
 			else return false;
 			
 		}
-		FindWindowFromMiniFrames(pBar,szWindow,ppBlock,pDockStyle,pSecIndex,ppFrame,ref dwMisc);
+		FindWindowFromMiniFrames(pBar,szWindow,ppBlock,pDockStyle,pSecIndex,ppFrame,ref dwMisc,pPersistInfo);
 		int ret1=dwMisc&Window32AndCst.FDVISIBLEMASK;
 		if(ret1!=0) return true;
 		else return false;
@@ -694,10 +694,11 @@ internal partial class CBaseFrame {
 	
 	/// <summary>
 	/// Searches single-section floating frames for szWindow and fills slot 0 or 1 by the current
-	/// flag, like FindWindowPosition. Only a current hit ORs its flags into dwMisc.
+	/// flag, like FindWindowPosition. Only a current hit ORs its flags into dwMisc. The saved entry
+	/// goes to pPersistInfo unless a docked current place was found already.
 	/// </summary>
 	public void FindWindowFromMiniFrames(DockFloatControl pBar,string szWindow,
-		CDockBlock[] parBlock,int[] parDockStyle,int[] parSecIndex,CBaseFrame[] parFrame,ref int dwMisc) {
+		CDockBlock[] parBlock,int[] parDockStyle,int[] parSecIndex,CBaseFrame[] parFrame,ref int dwMisc,CPersistInfo[] pPersistInfo) {
 		// Unlike FindRelationWindowFromMiniFrames, this does not check for a null frame list.
 		int iFFS=CMiFrameWnd.m_pFloatFrames.GetCount();
 		if(iFFS<=0) return ;
@@ -708,7 +709,7 @@ internal partial class CBaseFrame {
 			int iStackSize=frame.m_ppDockStacks[0].m_DockSection.GetCount();
 			if(iStackSize==1) {
 				DOCKSECTION sec=(DOCKSECTION)frame.m_ppDockStacks[0].m_DockSection.m_ppPtr[0];
-				CDockBlock block=FindBlock(pBar,szWindow,sec.m_pDockState,ref iMisc,null);
+				CDockBlock block=FindBlock(pBar,szWindow,sec.m_pDockState,ref iMisc,parBlock[0]==null?pPersistInfo:null);
 				if(block!=null) {
 				 	 if((iMisc&Window32AndCst.FDCURRENTMASK)!=0) {	
 					 	parBlock[0]=block;

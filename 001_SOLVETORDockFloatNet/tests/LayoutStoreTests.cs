@@ -59,7 +59,8 @@ namespace DockFloatTests
 		}
 
 		/// <summary>
-		/// Moves the frame and every kind of place a layout knows, by the user's means, and saves.
+		/// Moves the frame and every kind of place a layout knows, by the user's means, and saves:
+		/// Tasks dragged out of its strip floats in a tab in front of Notes.
 		/// </summary>
 		private static void SaveChangedLayout()
 		{
@@ -76,10 +77,9 @@ namespace DockFloatTests
 			f.Output.m_Form.Bounds = new Rectangle(20, 30, 250, 200);
 			f.Watch.CanFloat = false;
 			f.Watch.Visible = false;
-			Gui.Drag(f.Notes.m_DragLabel, new Point(20, 5), f.Tasks.m_DragLabel.PointToScreen(new Point(40, 5)));
 			CDragTab strip = f.Browser.m_pCurBlock.pdragtab;
 			CTabPosText tab = (CTabPosText)strip.m_Tabs.m_ppPtr[1];
-			Gui.Drag(strip, new Point((tab.m_iBegin + tab.m_iEnd) / 2, 5), f.PointToScreen(new Point(f.ClientSize.Width / 2, f.ClientSize.Height / 3)));
+			Gui.Drag(strip, new Point((tab.m_iBegin + tab.m_iEnd) / 2, 5), f.Notes.m_DragLabel.PointToScreen(new Point(40, 5)));
 			Rectangle free = f.RectangleToScreen(DockFrame.baseFrame.m_rcLeftOver);
 			Gui.Drag(f.Bar.m_DragLabel, new Point(5, 5), new Point(free.Left + free.Width / 2, free.Bottom - 40));
 			Control slider = ((DOCKSECTION)DockFrame.baseFrame.m_ppDockStacks[DockFloatControl.IDW_DOCKBAR_BOTTOM].m_DockSection.m_ppPtr[0]).m_pSliderWnd;
@@ -106,7 +106,8 @@ namespace DockFloatTests
 			Assert.Contains("Debug AllowAll shown=False floats=True DockFloatControl pinned on 0", saved);
 			Assert.Contains("Watch Dock_Right shown=False floats=False", saved);
 			Assert.Contains("MdiThis {X=20,Y=30,Width=250,Height=200}", saved);
-			Assert.Contains("Tasks DOCK_TAB", saved);
+			Assert.Contains("Tasks DOCK_TAB shown=True floats=True DockFloatControl tab of 2", saved);
+			Assert.Contains("Notes DOCK_TAB shown=False floats=True DockFloatControl tab of 2", saved);
 			Assert.Contains(",Width=690,Height=160}", saved);
 			Assert.Equal(saved, File.ReadAllText(Path.Combine(dir, "loaded.txt")));
 		}
