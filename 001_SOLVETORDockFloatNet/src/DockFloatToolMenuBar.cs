@@ -373,7 +373,9 @@ namespace SOLVETOR.DockFloatNet
             EndDrag(pt);
             if (m_bFloating && Parent != null) 
             {
-                Parent.Bounds = m_rcCurrentTrack;
+                // The frame keeps the size of its bar, which a DockFloatStyleChanged handler may
+                // have laid out anew while the bar floated.
+                Parent.Location = m_rcCurrentTrack.Location;
                 m_ptPreFloating = m_rcCurrentTrack.Location;
             }
             // A floating bar has its custom button width reset. A docked bar keeps its position

@@ -141,7 +141,7 @@ Public Class MainFrameTests
     End Sub
 
     <Fact>
-    Public Sub ToolBar2DropsItsComboOnASideAndTakesItBackOnTop()
+    Public Sub ToolBar2DropsItsComboOnASideAndTakesItBackFloatingAndOnTop()
         Gui.Run(Gui.NewDir(), AddressOf ComboScenario)
     End Sub
 
@@ -157,6 +157,10 @@ Public Class MainFrameTests
         DragBar(bar2, New Point(free.Left + 4, free.Top + free.Height \ 2), DockFloat.Left)
         Assert.Equal(DockFloat.Left, bar2.DockFloatStyle)
         Assert.Null(combo.Parent)
+        ' Floated from the side, its frame takes the combo back in.
+        DragBar(bar2, New Point(free.Left + free.Width \ 2, free.Top + free.Height \ 2), DockFloat.Floating)
+        Assert.Same(bar2.ToolBar, combo.Parent)
+        Assert.True(bar2.TopLevelControl.Bounds.Contains(combo.RectangleToScreen(combo.ClientRectangle)))
         DragBar(bar2, f.PointToScreen(New Point(f.ClientSize.Width - 100, -4)), DockFloat.Top)
         Assert.Equal(DockFloat.Top, bar2.DockFloatStyle)
         Assert.Same(bar2.ToolBar, combo.Parent)

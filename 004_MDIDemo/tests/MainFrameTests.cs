@@ -141,7 +141,7 @@ namespace DockFloatTests
 		}
 
 		[Fact]
-		public void ToolBar2DropsItsComboOnASideAndTakesItBackOnTop()
+		public void ToolBar2DropsItsComboOnASideAndTakesItBackFloatingAndOnTop()
 		{
 			Gui.Run(Gui.NewDir(), () =>
 			{
@@ -159,6 +159,11 @@ namespace DockFloatTests
 				Assert.Equal(DockFloat.DOCK_LEFT, bar2.DockFloatStyle);
 				Assert.Null(combo.Parent);
 				Assert.Equal(5, bar2.ToolBar.Buttons.Count);
+
+				// Floated from the side, its frame takes the combo back in.
+				DragBar(bar2, new Point(free.Left + free.Width / 2, free.Top + free.Height / 2), DockFloat.Floating);
+				Assert.Same(bar2.ToolBar, combo.Parent);
+				Assert.True(bar2.TopLevelControl.Bounds.Contains(combo.RectangleToScreen(combo.ClientRectangle)));
 
 				DragBar(bar2, f.PointToScreen(new Point(f.ClientSize.Width - 100, -4)), DockFloat.DOCK_TOP);
 				Assert.Equal(DockFloat.DOCK_TOP, bar2.DockFloatStyle);
