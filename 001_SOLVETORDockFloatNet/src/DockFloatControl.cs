@@ -1211,12 +1211,15 @@ namespace SOLVETOR.DockFloatNet
 				}
 			}
 			FireStyleChange();
-			// A bar moves to other windows while it is dragged; the new one takes the mouse back.
+			// A bar moved to another window while it is dragged has lost the mouse. Once the X
+			// server has told so (asking it where the pointer is waits for its answer), the bar
+			// takes the mouse back, unless the button was let go meanwhile.
 			if(DragLabel.m_bPressed && m_DragLabel != null)
 			{
+				Point ptCursor = Cursor.Position;
 				Application.DoEvents();
-				m_DragLabel.Capture = false;
-				m_DragLabel.Capture = true;
+				if(DragLabel.m_bPressed)
+					m_DragLabel.Capture = true;
 			}
 		}
 

@@ -68,6 +68,7 @@ namespace SOLVETOR.DockFloatNet
 			CtrlButtonMap map = new CtrlButtonMap();
 			map.ctrl = ctrl;
 			map.button = button;
+			button.Style = (ToolBarButtonStyle)ButtonsInfo.PLACEHOLDER;
 			m_CtrlButtonMaps.AddTail(map);
 			Add(button);
 			ctrl.Parent = this;
@@ -110,6 +111,16 @@ namespace SOLVETOR.DockFloatNet
 					return map.ctrl;
 			}
 			return null;
+		}
+
+		/// <summary>
+		/// The width of a button's place on the bar: a hosted control's place is as wide as the
+		/// control, however wide the ToolBar makes its button.
+		/// </summary>
+		internal int GetPlaceWidth(ToolBarButton button)
+		{
+			Control ctrl = GetMapControl(button);
+			return ctrl != null ? ctrl.Width : button.Rectangle.Width;
 		}
 
 		/// <summary>

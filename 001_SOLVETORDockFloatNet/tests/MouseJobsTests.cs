@@ -202,6 +202,8 @@ namespace DockFloatTests
 			{
 				TestFrame f = Gui.Start<TestFrame>();
 				Point drop = Free(f, 50, 80);
+				// The pointer is where the user lets go.
+				Cursor.Position = drop;
 				Gui.Drag(f.Bar.m_DragLabel, new Point(5, 5), drop);
 				Assert.Equal(DockFloat.Floating, f.Bar.DockFloatStyle);
 				Form frame = (Form)f.Bar.TopLevelControl;
@@ -211,6 +213,16 @@ namespace DockFloatTests
 				Assert.Equal(DockStyle.Top, f.Bar.m_DragLabel.Dock);
 				foreach(ToolBarButton button in f.Bar.ToolBar.Buttons)
 					Assert.True(f.Bar.ToolBar.ClientRectangle.Contains(button.Rectangle));
+
+				// Let go, the bar leaves the mouse free: the pointer moved over a panel no longer
+				// reaches the bar's handle.
+				int moves = 0, steps = 0;
+				f.Bar.m_DragLabel.MouseMove += delegate { moves++; };
+				Control text = f.Watch.DockFloatContent;
+				Cursor.Position = text.PointToScreen(new Point(10, 10));
+				Cursor.Position = text.PointToScreen(new Point(20, 20));
+				Wait(() => ++steps > 10);
+				Assert.Equal(0, moves);
 				f.Close();
 			});
 		}

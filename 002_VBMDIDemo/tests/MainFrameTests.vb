@@ -165,6 +165,9 @@ Public Class MainFrameTests
         Assert.Equal(DockFloat.Top, bar2.DockFloatStyle)
         Assert.Same(bar2.ToolBar, combo.Parent)
         Assert.Equal(80, combo.Width)
+        ' The bar's place for the combo is as wide as the combo.
+        Dim shown As Control = bar2.ToolBar.Parent
+        Assert.True(shown.RectangleToScreen(shown.ClientRectangle).Contains(combo.RectangleToScreen(combo.ClientRectangle)))
         f.Close()
     End Sub
 

@@ -170,6 +170,9 @@ namespace DockFloatTests
 				Assert.Same(bar2.ToolBar, combo.Parent);
 				Assert.Equal(80, combo.Width);
 				Assert.Equal(6, bar2.ToolBar.Buttons.Count);
+				// The bar's place for the combo is as wide as the combo.
+				Control shown = bar2.ToolBar.Parent;
+				Assert.True(shown.RectangleToScreen(shown.ClientRectangle).Contains(combo.RectangleToScreen(combo.ClientRectangle)));
 				f.Close();
 			});
 		}
