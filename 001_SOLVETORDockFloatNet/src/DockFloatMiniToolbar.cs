@@ -192,7 +192,7 @@ namespace SOLVETOR.DockFloatNet
 					pButtonsInfo = new ButtonsInfo();
 					if(bCollection)
 					{
-						pButtonsInfo.fwidth = pButton.Parent is ToolBarEx ? ((ToolBarEx)pButton.Parent).GetPlaceWidth(pButton) : pButton.Rectangle.Width;
+						pButtonsInfo.fwidth = ToolBarEx.GetPlaceWidth(pButton);
 						pButtonsInfo.m_Object = pButton;
 					}
 					else

@@ -117,9 +117,9 @@ namespace SOLVETOR.DockFloatNet
 		/// The width of a button's place on the bar: a hosted control's place is as wide as the
 		/// control, however wide the ToolBar makes its button.
 		/// </summary>
-		internal int GetPlaceWidth(ToolBarButton button)
+		internal static int GetPlaceWidth(ToolBarButton button)
 		{
-			Control ctrl = GetMapControl(button);
+			Control ctrl = button.Parent is ToolBarEx ? ((ToolBarEx)button.Parent).GetMapControl(button) : null;
 			return ctrl != null ? ctrl.Width : button.Rectangle.Width;
 		}
 
