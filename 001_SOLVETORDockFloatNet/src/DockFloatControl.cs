@@ -1211,11 +1211,13 @@ namespace SOLVETOR.DockFloatNet
 				}
 			}
 			FireStyleChange();
-			// A bar moved to another window while it is dragged has lost the mouse. Once the X
-			// server has told so (asking it where the pointer is waits for its answer), the bar
-			// takes the mouse back, unless the button was let go meanwhile.
+			// A bar moved to another window while it is dragged has lost the mouse, which its label
+			// may not have been told. The label lets the mouse go; once the X server has told all
+			// of it (asking it where the pointer is waits for its answer), the bar takes the mouse
+			// back, unless the button was let go meanwhile.
 			if(DragLabel.m_bPressed && m_DragLabel != null)
 			{
+				m_DragLabel.Capture = false;
 				Point ptCursor = Cursor.Position;
 				Application.DoEvents();
 				if(DragLabel.m_bPressed)

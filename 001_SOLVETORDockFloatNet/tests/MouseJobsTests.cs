@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using SOLVETOR.DockFloatNet;
@@ -214,15 +215,67 @@ namespace DockFloatTests
 				foreach(ToolBarButton button in f.Bar.ToolBar.Buttons)
 					Assert.True(f.Bar.ToolBar.ClientRectangle.Contains(button.Rectangle));
 
-				// Let go, the bar leaves the mouse free: the pointer moved over a panel no longer
-				// reaches the bar's handle.
-				int moves = 0, steps = 0;
-				f.Bar.m_DragLabel.MouseMove += delegate { moves++; };
-				Control text = f.Watch.DockFloatContent;
-				Cursor.Position = text.PointToScreen(new Point(10, 10));
-				Cursor.Position = text.PointToScreen(new Point(20, 20));
-				Wait(() => ++steps > 10);
-				Assert.Equal(0, moves);
+				Assert.Equal(0, MovesAfterLetGo(f));
+				f.Close();
+			});
+		}
+
+		/// <summary>
+		/// Let go, the bar leaves the mouse free: the pointer moved over a panel no longer reaches
+		/// the bar's handle. Gives how many moves still did.
+		/// </summary>
+		private static int MovesAfterLetGo(TestFrame f)
+		{
+			int moves = 0, steps = 0;
+			f.Bar.m_DragLabel.MouseMove += delegate { moves++; };
+			Control text = f.Watch.DockFloatContent;
+			Cursor.Position = text.PointToScreen(new Point(10, 10));
+			Cursor.Position = text.PointToScreen(new Point(20, 20));
+			Wait(() => ++steps > 10);
+			return moves;
+		}
+
+		/// <summary>
+		/// Presses the bar's handle and moves the X pointer to a screen point in ten steps, as a
+		/// mouse does: each move reaches the handle only as X delivers it. Then lets go there.
+		/// </summary>
+		private static void DragByPointer(DockFloatToolBar bar, Point target)
+		{
+			Form f = (Form)bar.m_DragLabel.FindForm();
+			// Setting Cursor.Position also makes up a move of Mono's own, in the coordinates of the
+			// window under the pointer; a move asked of the frame's window makes up none.
+			MethodInfo warp = typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("SetCursorPos", BindingFlags.Static | BindingFlags.NonPublic);
+			Point from = bar.m_DragLabel.PointToScreen(new Point(5, 5)), p = from;
+			for(int i = 0; i <= 10; i++)
+			{
+				p = f.PointToClient(new Point(from.X + (target.X - from.X) * i / 10, from.Y + (target.Y - from.Y) * i / 10));
+				warp.Invoke(null, new object[] { f.Handle, p.X, p.Y });
+				// Asking X where the pointer is waits until the move's event has come.
+				p = Cursor.Position;
+				Gui.Pump();
+				if(i == 0)
+					Gui.Mouse(bar.m_DragLabel, "OnMouseDown", 5, 5);
+			}
+			p = bar.m_DragLabel.PointToClient(p);
+			Gui.Mouse(bar.m_DragLabel, "OnMouseUp", p.X, p.Y);
+		}
+
+		[Fact]
+		public void ToolBarDockedOnASideFollowsThePointerOutOfTheTopRows()
+		{
+			Gui.Run(Gui.NewDir(), () =>
+			{
+				TestFrame f = Gui.Start<TestFrame>();
+				Rectangle client = f.RectangleToScreen(f.ClientRectangle);
+				DragByPointer(f.Bar, new Point(client.Left - 4, client.Top + client.Height / 2));
+				Assert.Equal(DockFloat.Left, f.Bar.DockFloatStyle);
+				DragByPointer(f.Bar, new Point(client.Left + client.Width / 2, client.Top - 4));
+				Assert.Equal(DockFloat.Top, f.Bar.DockFloatStyle);
+				Point drop = Free(f, 50, 80);
+				DragByPointer(f.Bar, drop);
+				Assert.Equal(DockFloat.Floating, f.Bar.DockFloatStyle);
+				Assert.True(f.Bar.TopLevelControl.Bounds.Contains(drop));
+				Assert.Equal(0, MovesAfterLetGo(f));
 				f.Close();
 			});
 		}
