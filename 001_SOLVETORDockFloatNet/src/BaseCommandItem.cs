@@ -25,7 +25,7 @@ namespace SOLVETOR.DockFloatNet
             m_rc = new Rectangle();
         }
 
-        public void GetSize(Size sz)
+        public void GetSize(ref Size sz)
         {
             sz.Width = m_rc.Width;
             sz.Height = m_rc.Height;

@@ -99,6 +99,7 @@ internal partial class CBaseFrame {
 				iOrg[i]=tabPosText.m_iEnd-end;
 				end=tabPosText.m_iEnd;
 		}
+		dc.Dispose();
 		// Only reachable when every tab measures zero wide. Returning here also prevents a
 		// division by zero in the scaling loop.
 		if(end<=iBegin) return;
@@ -130,6 +131,7 @@ internal partial class CBaseFrame {
 			SizeF sizef=dc.MeasureString(sText,hFont);
 			size.Width=(int)sizef.Width;
 			size.Height=(int)sizef.Height;
+			dc.Dispose();
 			return;
 		}
 	}
@@ -156,12 +158,12 @@ internal partial class CBaseFrame {
 				bool bIn=true;
 				int i;
 				// Adds dots one at a time, up to three. If even the dots alone are too wide, the
-				// caption is just the dots that overflowed, with no letters.
+				// caption is just the dots that still fit, with no letters.
 				for(i=0;i<3;i++) {
 					sAdd+=".";
 					GetTextSize(Ctrl,hTextFont,sAdd,ref size);
 					if(size.Width>iReal) {
-						sRet=sAdd;
+						sRet=sAdd.Substring(1);
 						bIn=false;
 						break;
 					}				
@@ -169,15 +171,14 @@ internal partial class CBaseFrame {
 				if(bIn) {
 					int len=sOrgText.Length;
 					// Adds one more leading character at a time, with the dots appended, and stops
-					// at the first prefix whose width exceeds iReal. That first overflowing string
-					// is what gets returned.
+					// at the first prefix whose width exceeds iReal. The prefix before it, which
+					// still fits, is what gets returned.
 					for(i=0;i<len;i++) {
 						sText=sOrgText.Substring(0,i+1);
 						sText+=sAdd;
 						GetTextSize(Ctrl,hTextFont,sText,ref size);
 						if(size.Width>iReal) {
-							sAdd=String.Copy(sText);
-							sRet=sAdd;
+							sRet=sOrgText.Substring(0,i)+sAdd;
 							break;
 						} 
 					}
@@ -328,7 +329,7 @@ internal partial class CBaseFrame {
 				// Only keys arriving inside a SizeWnd, or outside any dock container when the main
 				// control is a Form, are checked against the main menu.
 				if((parent is SizeWnd) || ((parent==null)&&(m_UserControl is Form))) {
-					Menu menu=((Form)m_UserControl).Menu;
+					Menu menu=(m_UserControl is Form)?((Form)m_UserControl).Menu:null;
 					int iCtl=0;
 					if(m_bHasControlKey) iCtl=(int)Keys.Control;	
 					if(m_bHasShiftKey) iCtl|=(int)Keys.Shift;
@@ -1324,7 +1325,7 @@ internal partial class CBaseFrame {
 				i+=jj;
 			}
 		}
-		for(int j=preMarkIndex+1;j<iNeiDSSize-preMarkIndex-1;j++) {
+		for(int j=preMarkIndex+1;j<iNeiDSSize;j++) {
 			CRegDockSection pNextSec=(CRegDockSection)pSecNeiArr.m_ppPtr[j];
 			if(bNeiLeftTop) {
 				pNextSec.iltneibor=i-1;
@@ -1374,6 +1375,8 @@ internal partial class CBaseFrame {
 				newblock.prc=tmpBlock.prc;
 				newblock.bregempty=tmpBlock.bregempty;
 				newblock.btstyle=tmpBlock.btstyle;
+				newblock.btalign=tmpBlock.btalign;
+				newblock.sizedock=tmpBlock.sizedock;
 				newblock.previsible=tmpBlock.previsible;
 				newblock.idockleft=tmpBlock.idockleft;
 				newblock.idocktop=tmpBlock.idocktop;

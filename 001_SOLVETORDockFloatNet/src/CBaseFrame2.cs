@@ -206,9 +206,7 @@ internal partial class CBaseFrame {
 		if((rc.Bottom<rc.Top)) {
 			Squeeze((byte)DockFloatControl.IDW_DOCKBAR_TOP,rc.Bottom-rc.Top,ref iLTChg,ref iRBChg);
 			rc.Y+=iLTChg;
-			// Unlike the width case, Height is overwritten with the difference of the two changes
-			// and not adjusted by it.
-			rc.Height=iRBChg-iLTChg;
+			rc.Height+=iRBChg-iLTChg;
 		}
 		m_iCliWidth=width;
 		m_iCliHeight=height;
@@ -932,7 +930,7 @@ internal partial class CBaseFrame {
 	/// it would, the target is cancelled by setting the style to 255. Index 65535 stands for "after
 	/// everything".
 	/// </summary>
-	public void CheckWithPinSections(CTmpDockContext pTmpContext,ref byte btDockStyle,Size pShowSize) {
+	public void CheckWithPinSections(CTmpDockContext pTmpContext,ref byte btDockStyle,ref Size pShowSize) {
 		DOCKSECTION pMyLTDockSec=null;
 		DOCKSECTION pMyRBDockSec=null;
 		DOCKSECTION pLTDockSec=null;
@@ -1981,7 +1979,7 @@ internal partial class CBaseFrame {
 			if(bar.Visible&&bar.m_pCurDockFrame!=null&&!bar.m_pCurDockFrame.m_bDockMany) {
 				Form com=(Form)bar.m_pCurDockFrame.m_UserControl;
 				com.MaximizeBox=true;
-				com.Text="AAAA";
+				com.Text=bar.Text;
 				com.ShowInTaskbar=true;
 				com.Owner=null;
 				com.WindowState=FormWindowState.Minimized;

@@ -106,13 +106,13 @@ namespace SOLVETOR.DockFloatNet
                     this.m_Tabs.RemoveAt(i);
 
                     // Removing a tab after the active one leaves m_iActive valid. Otherwise the
-                    // active index moves back one, e.g. active 2 and remove 2 gives 1; removing
-                    // index 0 gives -1, clamped to 0.
+                    // active index moves back one, e.g. active 2 and remove 0 or 2 gives 1;
+                    // active 0 and remove 0 gives -1, clamped to 0.
                     if (this.m_iActive < i)
                     {
                         break;
                     }
-                    this.m_iActive = i - 1;
+                    this.m_iActive = this.m_iActive - 1;
 
                     if (this.m_iActive >= 0)
                     {

@@ -257,14 +257,14 @@ namespace SOLVETOR.DockFloatNet
 			}
 			else if( pBar.m_btCurDockStyle == DockFloatControl.IDW_DOCKBAR_RIGHT )
 			{
-				rc.X = rc.Left - rcBar.Width;
+				// A right strip pops leftward: the popup's left is placed the bar width plus both
+				// borders left of the strip.
+				rc.X = rc.Left - rcBar.Width - 2 * sizeBorderx;
 				rc.Width = rcBar.Width;
 				rc.Y += m_iBegin;
 				rc.Height -= (m_iBegin + m_iEnd);
 				rcPopup = rc;
-				// Unlike the other branches, the widening goes to rc and not rcPopup; rc is
-				// recomputed below from rcPopup.
-				rc.Width += 2 * sizeBorderx;
+				rcPopup.Width += 2 * sizeBorderx;
 			}
 			else if( pBar.m_btCurDockStyle == DockFloatControl.IDW_DOCKBAR_TOP )
 			{
@@ -474,6 +474,7 @@ namespace SOLVETOR.DockFloatNet
 					m_hWnd, 
 					nonBoldFont, 
 					m_pSliderWnd.m_btDockStyle, delta1st);
+				nonBoldFont.Dispose();
 			}
 			m_iBegin = delta1st;
 			m_iEnd = delta2nd;

@@ -220,7 +220,7 @@ namespace SOLVETOR.DockFloatNet
                     bCust = true;
                 }
         
-                Pen ps = new Pen(SystemColors.ControlText, 1); 
+                Pen ps = SystemPens.ControlText; 
                 
                 bool bTopBottom = m_dfCtrl.DockTopBottom(m_dfCtrl.m_btCurDockStyle);
                 if( bTopBottom)
@@ -242,8 +242,7 @@ namespace SOLVETOR.DockFloatNet
                     rectFocus.Width -= 1;                      //This is for fit excatly to the rectangle frame
                     rectFocus.Height -= 1;                     //DofillRect calc with (width + 1)
 
-                    Pen perim=new Pen(SystemColors.HotTrack, 1);
-                    e.Graphics.DrawRectangle(perim, rectFocus);
+                    e.Graphics.DrawRectangle(SystemPens.HotTrack, rectFocus);
                 }
 
 
@@ -292,7 +291,7 @@ namespace SOLVETOR.DockFloatNet
                 }
                 
                 pts[2]=pt;
-                e.Graphics.FillPolygon(new SolidBrush(SystemColors.ControlText),pts);
+                e.Graphics.FillPolygon(SystemBrushes.ControlText,pts);
                 
 
             }
@@ -315,7 +314,7 @@ namespace SOLVETOR.DockFloatNet
                 g.DrawLine(ps, (ixoff), iyoff, (ixoff + 2), (iyoff + 2));
                 g.DrawLine(ps, (ixoff), iyoff + 1, (ixoff + 2), (iyoff + 3));
                 g.DrawLine(ps, ixoff + 4, iyoff, ixoff + 2, iyoff + 2);
-                g.DrawLine(ps, ixoff + 4, iyoff + 1, ixoff + 2, iyoff + 2);
+                g.DrawLine(ps, ixoff + 4, iyoff + 1, ixoff + 2, iyoff + 3);
             }
         }
     }

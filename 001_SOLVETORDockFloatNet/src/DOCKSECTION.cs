@@ -592,8 +592,8 @@ namespace SOLVETOR.DockFloatNet
                 if (str.Length < 1) return (false);
             }
 
-            // Any block holding a bar is valid, as is one whose left edge differs from -60000.
-            if (pBlock.pfloatdockbar != null || pBlock.prc.Left != -60000)
+            // Any block holding a bar is valid, as is one whose left edge is not the -6000 marker.
+            if (pBlock.pfloatdockbar != null || pBlock.prc.Left != -6000)
                 return true;
 
             // For a tab only the first persisted entry decides. The loop returns on its first

@@ -114,7 +114,7 @@ namespace SOLVETOR.DockFloatNet
 		{
 			base.OnPaint(e);
 			Graphics g = e.Graphics;
-			Pen pen = new Pen(SystemColors.ControlText, 1.0f);
+			Pen pen = SystemPens.ControlText;
 			int iSelfWidth = this.Width;
 			int iSelfHeight = this.Height;
 			Rectangle rc = new Rectangle();

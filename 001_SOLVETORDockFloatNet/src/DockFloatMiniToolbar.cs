@@ -703,8 +703,8 @@ namespace SOLVETOR.DockFloatNet
 		
 		/// <summary>
 		/// Styles 1 and 3 give one row: the sum of widths by the button height. Any other style
-		/// gives a vertical bar, one button wide, whose height is the total height that
-		/// GetPossibleLayout lays out.
+		/// gives a vertical bar measured along its length: Width is the total length that
+		/// GetPossibleLayout lays out and Height one button wide, as the callers read it.
 		/// </summary>
 		internal void GetButtonsDim(ref Size pSize, int iStyle)
 		{

@@ -257,6 +257,7 @@ namespace SOLVETOR.DockFloatNet
                             m_pToolBar.Buttons.RemoveAt(nt);
                             m_pToolBar.Buttons.Insert(nt, vToolbar.Buttons[n]);
                         }
+                vToolbar.Dispose();
                 // For left/right docking, iBegin runs along Top and iOffset along Left, the
                 // reverse of top/bottom docking.
                 this.Top = iBegin;
@@ -669,6 +670,9 @@ namespace SOLVETOR.DockFloatNet
 
         private void InstallMenuHook()
         {
+            // One hook serves every later click; it is not installed again.
+            if (m_iSysMenuHook != 0)
+                return;
             // This field also keeps the delegate alive for as long as the native hook is
             // installed.
             m_SysMenuDelgate = new SysMenuHookDelegate(SysMenuHook.OnSysMenuHook);
@@ -737,8 +741,8 @@ namespace SOLVETOR.DockFloatNet
             }
             if (m.Msg == Window32AndCst.WM_NCLBUTTONDOWN)
             {
-                // A non-client left click with one of these hit-test codes installs the menu hook
-                // and passes the message through. Each such click installs the hook again.
+                // A non-client left click with one of these hit-test codes installs the menu hook,
+                // once, and passes the message through.
                 if ((int)m.WParam == 3 ||
                     (int)m.WParam == 5)
                 {

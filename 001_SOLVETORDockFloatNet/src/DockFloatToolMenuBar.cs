@@ -334,7 +334,7 @@ namespace SOLVETOR.DockFloatNet
                 m_pTmpContext.m_btDockStyle = 255;
             }
             Rectangle rcTrack = m_rcCurrentTrack;
-            if (btDockStyle > 7 && m_iXWidth >= 0 && m_iYHeight > 0)
+            if (btDockStyle > 7 && m_iXWidth > 0 && m_iYHeight > 0)
             {
                 {
                     // Keeps the grab point at the same proportion of the window. For example, with

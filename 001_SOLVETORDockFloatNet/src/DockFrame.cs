@@ -849,7 +849,7 @@ namespace SOLVETOR.DockFloatNet
 
 			Point pt=new Point(e.X,e.Y);
 			Point point=Location;
-			point=PointToScreen(point);
+			point=Parent.PointToScreen(point);
 			point.X=point.X+pt.X;
 			point.Y=point.Y+pt.Y;
 			m_bPressed=false; m_bMoved=false; Capture=false;

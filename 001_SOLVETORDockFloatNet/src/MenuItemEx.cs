@@ -143,6 +143,9 @@ namespace SOLVETOR.DockFloatNet
 							int iCount = groupList.GetCount();
 							if(iCount == 0 || ( iCount > 0 && groupList.m_ppPtr[iCount-1] != groupChildList))
 							{
+								// Its items take the column's widest width, as a Break gives them.
+								for(int j = 0;j < groupChildList.GetCount();j++)
+									((MenuItemEx)groupChildList.m_ppPtr[j]).SetWidth(imaxWidth);
 								groupList.AddTail(groupChildList);
 							}							
 						}
@@ -644,7 +647,7 @@ namespace SOLVETOR.DockFloatNet
 			MenuItemEx mexRet = null;
 			foreach(MenuItem item in MenuItems)
 			{
-				if(item is MenuItemEx &&  this.Visible)
+				if(item is MenuItemEx &&  item.Visible)
 				{
 					MenuItemEx mex = (MenuItemEx)item;
 					Rectangle rc = mex.m_rc;
@@ -854,6 +857,8 @@ namespace SOLVETOR.DockFloatNet
 			m_Timer.Stop();
 			m_Timer.Tick -= new EventHandler(TimeElapsed);
 			m_Timer = null;
+			// The next selection closes the menu again.
+			((System.Windows.Forms.ComboBox)m_Control).SelectedIndexChanged += new EventHandler(ComboSelectedIndexChange);
 			DockFloatToolMenuBar.m_KeyMouseFilter.m_FirstPopup.m_MenuItemEx.DestroyPopup();
 			DockFloatToolMenuBar.m_KeyMouseFilter.m_FirstPopup = null;				
 		}
@@ -931,8 +936,7 @@ namespace SOLVETOR.DockFloatNet
 				rc.X += BORDER;
 				rc.Width =  m_iBannerWidth;
 				rc.Height -= 2 * BORDER;
-				System.Drawing.SolidBrush brush = new SolidBrush(SystemColors.Highlight);
-				g.FillRectangle(brush,rc);
+				g.FillRectangle(SystemBrushes.Highlight,rc);
 			}
 		}
 		/// <summary>
@@ -1035,7 +1039,7 @@ namespace SOLVETOR.DockFloatNet
 			}
 			if(MenuItems.Count >0)
 			{
-				ControlPaint.DrawMenuGlyph(g,rc.Right-10,rc.Top,10,10,MenuGlyph.Bullet);
+				ControlPaint.DrawMenuGlyph(g,rc.Right-10,rc.Top,10,10,MenuGlyph.Arrow);
 			}
 			brush.Dispose();
 		}

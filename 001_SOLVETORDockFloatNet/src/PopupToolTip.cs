@@ -183,7 +183,8 @@ namespace SOLVETOR.DockFloatNet
 			m_ToolTipExt = tex;
 			m_iTipIndex = iIndex;
 			m_sToolTip = sTip;
-			// The timer is restarted so the delay counts from the new control.
+			// The timer and its count are restarted so the delay counts from the new control.
+			m_iDelayStartCount = 0;
 			m_Timer.Stop();
 			m_Timer.Start();
 		}
@@ -256,6 +257,8 @@ namespace SOLVETOR.DockFloatNet
 						Graphics g			= this.CreateGraphics();
 
 						region.GetBounds(g);
+						g.Dispose();
+						region.Dispose();
 					}
 					else
 					{
@@ -373,6 +376,7 @@ namespace SOLVETOR.DockFloatNet
 							{
 								Y	= ptMouse.Y + MOUSEDISTANCEHW;
 								m_iSide	= 1;
+								rcBody.Y	= BALOONHW;
 							}
 							else if(ptMouse.Y - defHeight - MOUSEDISTANCEHW > m_rcWorkArea.Top)
 							{
@@ -446,7 +450,7 @@ namespace SOLVETOR.DockFloatNet
 				backBrush.Dispose();
 
 				backBrush	= new SolidBrush(SystemColors.InfoText);
-				e.Graphics.DrawRectangle(new Pen(SystemColors.InfoText), 0, 0, 
+				e.Graphics.DrawRectangle(SystemPens.InfoText, 0, 0, 
 					ClientRectangle.Width - 1, ClientRectangle.Height - 1);
 				int iTop = 2;
 				// In a balloon below the target the text moves down past the pointer.

@@ -31,6 +31,7 @@ namespace SOLVETOR.DockFloatNet
                     m_Key = regsw.CreateSubKey(sStore);
                 else
                     m_Key = regsw.CreateSubKey(CBaseFrame.DEFAULTREGDIR);
+                regsw.Close();
                 if(m_Key == null)
                     return false;
             }
@@ -40,10 +41,11 @@ namespace SOLVETOR.DockFloatNet
                 regsw = sRootKey.OpenSubKey("Software",true);
                 if(regsw == null)
                     return false;
-                if(sStore!=null && sStore.Length > 1)
+                if(sStore!=null && sStore.Length > 0)
                     m_Key = regsw.OpenSubKey(sStore,true);
                 else
                     m_Key = regsw.OpenSubKey(CBaseFrame.DEFAULTREGDIR,true);
+                regsw.Close();
 
                 if(m_Key == null)
                     return false;
@@ -74,8 +76,12 @@ namespace SOLVETOR.DockFloatNet
         public override void  RemoveChild(String sChildKeyName)
         {  
             // DeleteSubKeyTree throws when the subkey is missing, hence the check.
-            if(m_Key.OpenSubKey(sChildKeyName)!=null)
+            RegistryKey child = m_Key.OpenSubKey(sChildKeyName);
+            if(child!=null)
+            {
+                child.Close();
                 m_Key.DeleteSubKeyTree(sChildKeyName);
+            }
 
         }
         public override bool  Save(DFStatesIO pParent, String sKey, int iValue)

@@ -160,6 +160,8 @@ namespace SOLVETOR.DockFloatNet
 			dwMisc <<= 8;
 			dwMisc |= pBlock.btstyle;
 			dwMisc <<= 8;
+			// Kept apart, as dwMisc is reused for each block's flags below.
+			int dwSecMisc = dwMisc;
 			string szTmp;
 			int iIndex = 0;
 			CDockBlock pCurBlock = m_pDockState;
@@ -216,7 +218,7 @@ namespace SOLVETOR.DockFloatNet
 			// a BLOCKNONE terminator instead.
 			if(pRegKey is RegistryDFStatesIO)
 			{
-				pRegKey.Save(null,"MISC",dwMisc);
+				pRegKey.Save(null,"MISC",dwSecMisc);
 			}
 			else
 			{
@@ -273,8 +275,10 @@ namespace SOLVETOR.DockFloatNet
 		/// </summary>
 		public override void removeSliderWnd()
 		{
-			foreach(System.Windows.Forms.Control dkflctrl in m_hWnd.Controls)
+			// Walked from the end, as each bar moved out leaves the collection.
+			for(int i = m_hWnd.Controls.Count - 1; i >= 0; i--)
 			{
+				System.Windows.Forms.Control dkflctrl = m_hWnd.Controls[i];
 				dkflctrl.Visible = false;
 				((DockFloatControl)dkflctrl).SetParent(DockFrame.baseFrame.m_UserControl);
 			}
@@ -559,7 +563,8 @@ namespace SOLVETOR.DockFloatNet
 					LocationInfo pInfo = new LocationInfo();
 					// The dock style is set on the context before measuring, since
 					// GetPossibleDockSize depends on the orientation.
-					pCurBlock.pfloatdockbar.m_pTmpContext.m_btDockStyle = m_pSliderWnd.m_btDockStyle;
+					if(m_pSliderWnd != null)
+						pCurBlock.pfloatdockbar.m_pTmpContext.m_btDockStyle = m_pSliderWnd.m_btDockStyle;
 					Rectangle rc = new Rectangle();
 
 					pCurBlock.pfloatdockbar.m_DFInternal.GetPossibleDockSize(ref pInfo.size,0,ref rc,false);
@@ -2012,6 +2017,11 @@ namespace SOLVETOR.DockFloatNet
 								szModified.Height = pItemInfo.iadjust;
                             ((CDFToolMenuInternal)(pBar.m_DFInternal)).RefreshPopupButtons(iResultL, iMax,
                                 ref szModified, iTotal, iTotal - iMax - pItemInfo.iadjust);
+							// The next bar in the row starts where this one ends.
+							if(btopbottom)
+								iMax += szModified.Width;
+							else
+								iMax += szModified.Height;
 						}
 						iResultL += m_iSubSecHW[j];
 						iResultT = i;

@@ -21,8 +21,7 @@ namespace SOLVETOR.DockFloatNet
                 #region Interface implementation
                 /// <summary>
                 /// When reading, returns true only if the root element EvviBex_DockFloatNetLayout
-                /// is found; otherwise falls through to the final return true with m_XMLNode left
-                /// as the document itself.
+                /// is found.
                 /// </summary>
                 public
                 bool
@@ -48,6 +47,7 @@ namespace SOLVETOR.DockFloatNet
                                     return true;
                                 }
                             }
+                            return false;
                         } else {
                             XmlDeclaration xmldecl;
                             xmldecl = m_Doc.CreateXmlDeclaration("1.0",null,null);

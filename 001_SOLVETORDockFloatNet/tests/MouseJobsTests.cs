@@ -148,6 +148,23 @@ namespace DockFloatTests
 				Assert.Null(DockFrame.baseFrame.m_pPinPopupFrame);
 				Assert.False(f.Debug.Visible);
 
+				// A panel on the right strip slides out as wide as it was docked, as on the left.
+				int watchWidth = f.Watch.Width;
+				f.Watch.PinStyle = PinType.Pin;
+				pin = f.Watch.m_DragLabel.m_rcPin;
+				Gui.Mouse(f.Watch.m_DragLabel, "OnMouseDown", pin.X + 2, pin.Y + 2);
+				Gui.Mouse(f.Watch.m_DragLabel, "OnMouseUp", pin.X + 2, pin.Y + 2);
+				CPinDOCKSECTION right = DockFrame.baseFrame.m_ppPinSections[DockFloatControl.IDW_DOCKBAR_RIGHT];
+				tab = (CTabPosText)right.m_PinBarList.m_ppPtr[0];
+				Point onRight = new Point(right.m_hWnd.Width / 2, (tab.m_iBegin + tab.m_iEnd) / 2);
+				Cursor.Position = right.m_hWnd.PointToScreen(onRight);
+				Gui.Mouse(right.m_hWnd, "OnMouseMove", onRight.X, onRight.Y);
+				Wait(() => f.Watch.Visible);
+				Assert.Equal(watchWidth, f.Watch.Width);
+				Assert.Equal(right.m_hWnd.RectangleToScreen(right.m_hWnd.ClientRectangle).Left, f.Watch.TopLevelControl.Bounds.Right);
+				Cursor.Position = Free(f, 60, 50);
+				Wait(() => DockFrame.baseFrame.m_pPinPopupFrame == null);
+
 				// The pin on the slid-out panel docks it where it was.
 				Cursor.Position = strip.m_hWnd.PointToScreen(onTab);
 				Gui.Mouse(strip.m_hWnd, "OnMouseMove", onTab.X, onTab.Y);
@@ -300,6 +317,52 @@ namespace DockFloatTests
 				Gui.Mouse(popup, "OnMouseDown", last.Rectangle.X + 2, last.Rectangle.Y + 2);
 				Gui.Mouse(popup, "OnMouseUp", last.Rectangle.X + 2, last.Rectangle.Y + 2);
 				Assert.Same(last, f.Clicked);
+				f.Close();
+			});
+		}
+
+		/// <summary>
+		/// A tool bar docked to the right of another in the same row.
+		/// </summary>
+		private static DockFloatToolBar BarBeside(DockFloatToolBar reference, string name)
+		{
+			ToolBarEx toolBar = new ToolBarEx();
+			for(int i = 0; i < 3; i++)
+				toolBar.Buttons.Add("");
+			DockFloatToolBar bar = new DockFloatToolBar();
+			bar.ToolBar = toolBar;
+			bar.Token = bar.Text = name;
+			bar.DockFloatStyle = DockFloat.Right;
+			bar.SetLayoutReference(reference);
+			bar.SetInitialLayout();
+			return bar;
+		}
+
+		[Fact]
+		public void ToolBarsSharingARowWrapSideBySideAndOutliveTheRow()
+		{
+			Gui.Run(Gui.NewDir(), () =>
+			{
+				TestFrame f = Gui.Start<TestFrame>();
+				DockFloatToolBar second = BarBeside(f.Bar, "Second"), third = BarBeside(second, "Third");
+				Gui.Pump();
+				Control row = f.Bar.Parent;
+				Assert.Same(row, third.Parent);
+				// Too short for one row: the first two share the first row, one after the other.
+				f.Width = 120;
+				Gui.Pump();
+				Assert.Equal(f.Bar.Right, second.Left);
+				Assert.True(third.Top >= f.Bar.Bottom);
+
+				// Hidden bars stay with the row; when the last one shown leaves, they are kept.
+				f.Width = 700;
+				second.Visible = false;
+				third.Visible = false;
+				Gui.Drag(f.Bar.m_DragLabel, new Point(5, 5), Free(f, 50, 50));
+				Assert.True(row.IsDisposed);
+				second.Visible = third.Visible = true;
+				Assert.False(second.IsDisposed || third.IsDisposed);
+				Assert.Equal(DockFloat.Top, second.DockFloatStyle);
 				f.Close();
 			});
 		}

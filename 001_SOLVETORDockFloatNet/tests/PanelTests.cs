@@ -65,5 +65,37 @@ namespace DockFloatTests
 				f.Close();
 			});
 		}
+
+		[Fact]
+		public void ATabTakenOutBeforeTheShownOneLeavesItShown()
+		{
+			Gui.Run(Gui.NewDir(), () =>
+			{
+				TestFrame f = Gui.Start<TestFrame>();
+				Gui.Drag(f.Notes.m_DragLabel, new Point(20, 5), f.Tasks.m_DragLabel.PointToScreen(new Point(30, 5)));
+				CDragTab strip = f.Tasks.m_pCurBlock.pdragtab;
+				Assert.Equal(3, strip.m_Tabs.GetCount());
+				f.Browser.ClearLayout();
+				Assert.Equal(2, strip.m_Tabs.GetCount());
+				Assert.True(f.Notes.Visible && !f.Tasks.Visible);
+				Assert.Same(f.Notes, f.Notes.m_pCurBlock.pfloatdockbar);
+				f.Close();
+			});
+		}
+
+		[Fact]
+		public void AShortFrameSqueezesTopAndBottomPanelsAroundTheFreeMiddle()
+		{
+			Gui.Run(Gui.NewDir(), () =>
+			{
+				TestFrame f = Gui.Start<TestFrame>();
+				f.Height = 250;
+				Gui.Pump();
+				Rectangle free = DockFrame.baseFrame.m_rcLeftOver;
+				Assert.Equal(free.Top - Window32AndCst.SLIDER_WND_HW, f.Output.Bottom);
+				Assert.Equal(free.Bottom + Window32AndCst.SLIDER_WND_HW, f.Tasks.Top);
+				f.Close();
+			});
+		}
 	}
 }
