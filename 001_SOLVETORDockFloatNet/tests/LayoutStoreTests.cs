@@ -70,9 +70,7 @@ namespace DockFloatTests
 			f.Bounds = new Rectangle(60, 50, 720, 520);
 			Gui.Pump();
 			f.Debug.PinStyle = PinType.Pin;
-			Rectangle pin = f.Debug.m_DragLabel.m_rcPin;
-			Gui.Mouse(f.Debug.m_DragLabel, "OnMouseDown", pin.X + 2, pin.Y + 2);
-			Gui.Mouse(f.Debug.m_DragLabel, "OnMouseUp", pin.X + 2, pin.Y + 2);
+			MouseJobsTests.ClickPin(f.Debug);
 			f.Output.CurrentType = ControlType.MdiThis;
 			f.Output.m_Form.Bounds = new Rectangle(20, 30, 250, 200);
 			f.Watch.CanFloat = false;

@@ -118,6 +118,27 @@ namespace DockFloatTests
 			});
 		}
 
+		/// <summary>
+		/// Clicks the pin on a panel's caption.
+		/// </summary>
+		internal static void ClickPin(DockFloatControl panel)
+		{
+			Rectangle pin = panel.m_DragLabel.m_rcPin;
+			Gui.Mouse(panel.m_DragLabel, "OnMouseDown", pin.X + 2, pin.Y + 2);
+			Gui.Mouse(panel.m_DragLabel, "OnMouseUp", pin.X + 2, pin.Y + 2);
+		}
+
+		/// <summary>
+		/// Rests the pointer on the first tab of a pin strip, as a user does to slide its panel out.
+		/// </summary>
+		private static void RestOnFirstTab(CPinDOCKSECTION strip)
+		{
+			CTabPosText tab = (CTabPosText)strip.m_PinBarList.m_ppPtr[0];
+			Point onTab = new Point(strip.m_hWnd.Width / 2, (tab.m_iBegin + tab.m_iEnd) / 2);
+			Cursor.Position = strip.m_hWnd.PointToScreen(onTab);
+			Gui.Mouse(strip.m_hWnd, "OnMouseMove", onTab.X, onTab.Y);
+		}
+
 		[Fact]
 		public void PinnedPanelSlidesOutOfItsStripAndBack()
 		{
@@ -126,18 +147,13 @@ namespace DockFloatTests
 				TestFrame f = Gui.Start<TestFrame>();
 				Rectangle docked = f.Debug.Bounds;
 				f.Debug.PinStyle = PinType.Pin;
-				Rectangle pin = f.Debug.m_DragLabel.m_rcPin;
-				Gui.Mouse(f.Debug.m_DragLabel, "OnMouseDown", pin.X + 2, pin.Y + 2);
-				Gui.Mouse(f.Debug.m_DragLabel, "OnMouseUp", pin.X + 2, pin.Y + 2);
+				ClickPin(f.Debug);
 				CPinDOCKSECTION strip = DockFrame.baseFrame.m_ppPinSections[DockFloatControl.IDW_DOCKBAR_LEFT];
 				Assert.Equal(1, strip.m_PinBarList.GetCount());
 				Assert.False(f.Debug.Visible);
 
 				// Resting on the strip's tab slides the panel out.
-				CTabPosText tab = (CTabPosText)strip.m_PinBarList.m_ppPtr[0];
-				Point onTab = new Point(strip.m_hWnd.Width / 2, (tab.m_iBegin + tab.m_iEnd) / 2);
-				Cursor.Position = strip.m_hWnd.PointToScreen(onTab);
-				Gui.Mouse(strip.m_hWnd, "OnMouseMove", onTab.X, onTab.Y);
+				RestOnFirstTab(strip);
 				Wait(() => DockFrame.baseFrame.m_pPinPopupFrame != null);
 				Assert.NotNull(DockFrame.baseFrame.m_pPinPopupFrame);
 				Assert.True(f.Debug.Visible);
@@ -151,14 +167,9 @@ namespace DockFloatTests
 				// A panel on the right strip slides out as wide as it was docked, as on the left.
 				int watchWidth = f.Watch.Width;
 				f.Watch.PinStyle = PinType.Pin;
-				pin = f.Watch.m_DragLabel.m_rcPin;
-				Gui.Mouse(f.Watch.m_DragLabel, "OnMouseDown", pin.X + 2, pin.Y + 2);
-				Gui.Mouse(f.Watch.m_DragLabel, "OnMouseUp", pin.X + 2, pin.Y + 2);
+				ClickPin(f.Watch);
 				CPinDOCKSECTION right = DockFrame.baseFrame.m_ppPinSections[DockFloatControl.IDW_DOCKBAR_RIGHT];
-				tab = (CTabPosText)right.m_PinBarList.m_ppPtr[0];
-				Point onRight = new Point(right.m_hWnd.Width / 2, (tab.m_iBegin + tab.m_iEnd) / 2);
-				Cursor.Position = right.m_hWnd.PointToScreen(onRight);
-				Gui.Mouse(right.m_hWnd, "OnMouseMove", onRight.X, onRight.Y);
+				RestOnFirstTab(right);
 				Wait(() => f.Watch.Visible);
 				Assert.Equal(watchWidth, f.Watch.Width);
 				Assert.Equal(right.m_hWnd.RectangleToScreen(right.m_hWnd.ClientRectangle).Left, f.Watch.TopLevelControl.Bounds.Right);
@@ -166,12 +177,9 @@ namespace DockFloatTests
 				Wait(() => DockFrame.baseFrame.m_pPinPopupFrame == null);
 
 				// The pin on the slid-out panel docks it where it was.
-				Cursor.Position = strip.m_hWnd.PointToScreen(onTab);
-				Gui.Mouse(strip.m_hWnd, "OnMouseMove", onTab.X, onTab.Y);
+				RestOnFirstTab(strip);
 				Wait(() => f.Debug.Visible);
-				pin = f.Debug.m_DragLabel.m_rcPin;
-				Gui.Mouse(f.Debug.m_DragLabel, "OnMouseDown", pin.X + 2, pin.Y + 2);
-				Gui.Mouse(f.Debug.m_DragLabel, "OnMouseUp", pin.X + 2, pin.Y + 2);
+				ClickPin(f.Debug);
 				Assert.Equal(0, strip.m_PinBarList.GetCount());
 				Assert.True(f.Debug.Visible);
 				Assert.Equal(docked, f.Debug.Bounds);
@@ -321,30 +329,14 @@ namespace DockFloatTests
 			});
 		}
 
-		/// <summary>
-		/// A tool bar docked to the right of another in the same row.
-		/// </summary>
-		private static DockFloatToolBar BarBeside(DockFloatToolBar reference, string name)
-		{
-			ToolBarEx toolBar = new ToolBarEx();
-			for(int i = 0; i < 3; i++)
-				toolBar.Buttons.Add("");
-			DockFloatToolBar bar = new DockFloatToolBar();
-			bar.ToolBar = toolBar;
-			bar.Token = bar.Text = name;
-			bar.DockFloatStyle = DockFloat.Right;
-			bar.SetLayoutReference(reference);
-			bar.SetInitialLayout();
-			return bar;
-		}
-
 		[Fact]
 		public void ToolBarsSharingARowWrapSideBySideAndOutliveTheRow()
 		{
 			Gui.Run(Gui.NewDir(), () =>
 			{
 				TestFrame f = Gui.Start<TestFrame>();
-				DockFloatToolBar second = BarBeside(f.Bar, "Second"), third = BarBeside(second, "Third");
+				DockFloatToolBar second = TestFrame.NewToolBar("Second", 3, DockFloat.Right, f.Bar);
+				DockFloatToolBar third = TestFrame.NewToolBar("Third", 3, DockFloat.Right, second);
 				Gui.Pump();
 				Control row = f.Bar.Parent;
 				Assert.Same(row, third.Parent);

@@ -59,15 +59,8 @@ namespace DockFloatTests
 		private void Build()
 		{
 			LoadFrom(Store);
-			ToolBarEx toolBar = new ToolBarEx();
-			for(int i = 0; i < 5; i++)
-				toolBar.Buttons.Add("");
-			toolBar.ButtonClick += delegate(object s, ToolBarButtonClickEventArgs e) { Clicked = e.Button; };
-			Bar = new DockFloatToolBar();
-			Bar.ToolBar = toolBar;
-			Bar.Token = Bar.Text = "Bar";
-			Bar.DockFloatStyle = DockFloat.Top;
-			Bar.SetInitialLayout();
+			Bar = NewToolBar("Bar", 5, DockFloat.Top, null);
+			Bar.ToolBar.ButtonClick += delegate(object s, ToolBarButtonClickEventArgs e) { Clicked = e.Button; };
 
 			Debug = Panel("Debug", new TextBox(), DockFloat.Left, null);
 			Output = Panel("Output", new ListBox(), DockFloat.Top, null);
@@ -75,6 +68,23 @@ namespace DockFloatTests
 			Browser = Panel("Browser", new ListView(), DockFloat.Bottom, null);
 			Tasks = Panel("Tasks", new ListView(), DockFloat.DOCK_TAB, Browser);
 			Notes = Panel("Notes", new TextBox(), DockFloat.Floating, null);
+		}
+
+		/// <summary>
+		/// A tool bar of blank buttons, placed as style and reference say.
+		/// </summary>
+		public static DockFloatToolBar NewToolBar(string name, int buttons, DockFloat style, DockFloatControl reference)
+		{
+			ToolBarEx toolBar = new ToolBarEx();
+			for(int i = 0; i < buttons; i++)
+				toolBar.Buttons.Add("");
+			DockFloatToolBar bar = new DockFloatToolBar();
+			bar.ToolBar = toolBar;
+			bar.Token = bar.Text = name;
+			bar.DockFloatStyle = style;
+			bar.SetLayoutReference(reference);
+			bar.SetInitialLayout();
+			return bar;
 		}
 
 		private DockFloatControl Panel(string name, Control content, DockFloat style, DockFloatControl reference)
