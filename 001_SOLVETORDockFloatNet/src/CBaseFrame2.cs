@@ -72,12 +72,12 @@ internal partial class CBaseFrame {
 				if(foreignArray[1]-m_iForeignWndHW[1]!=0) {
 					iDif=foreignArray[1]-m_iForeignWndHW[1];
 					m_iForeignWndHW[1]=foreignArray[1];
-					MoveSectionsInStack((byte)DockFloatControl.IDW_DOCKBAR_TOP,0,iDif);
+					MoveSectionsInStack(DockFloatControl.IDW_DOCKBAR_TOP,0,iDif);
 				}
 				if(foreignArray[3]-m_iForeignWndHW[3]!=0) {
 					iDif=foreignArray[3]-m_iForeignWndHW[3];
 					m_iForeignWndHW[3]=foreignArray[3];
-					MoveSectionsInStack((byte)DockFloatControl.IDW_DOCKBAR_BOTTOM,0,iDif);
+					MoveSectionsInStack(DockFloatControl.IDW_DOCKBAR_BOTTOM,0,iDif);
 				}
 				// -32767..32767 covers any coordinate, so every section on the crossing stacks is
 				// rechecked.
@@ -90,12 +90,12 @@ internal partial class CBaseFrame {
 				if(foreignArray[0]-m_iForeignWndHW[0]!=0) {
 					iDif=foreignArray[0]-m_iForeignWndHW[0];
 					m_iForeignWndHW[0]=foreignArray[0];
-					MoveSectionsInStack((byte)DockFloatControl.IDW_DOCKBAR_LEFT,0,iDif);
+					MoveSectionsInStack(DockFloatControl.IDW_DOCKBAR_LEFT,0,iDif);
 				}
 				if(foreignArray[2]-m_iForeignWndHW[2]!=0) {
 					iDif=foreignArray[2]-m_iForeignWndHW[2];
 					m_iForeignWndHW[2]=foreignArray[2];
-					MoveSectionsInStack((byte)DockFloatControl.IDW_DOCKBAR_RIGHT,0,iDif);
+					MoveSectionsInStack(DockFloatControl.IDW_DOCKBAR_RIGHT,0,iDif);
 				}
 				ShrinkSecs(DockFloatControl.IDW_DOCKBAR_TOP,-32767,32767);
 				ShrinkSecs(DockFloatControl.IDW_DOCKBAR_BOTTOM,-32767,32767);
@@ -129,7 +129,7 @@ internal partial class CBaseFrame {
 		byte orgStyle=btStyle;
 		while(idiff!=0) {
 		size=m_ppDockStacks[orgStyle].m_DockSection.GetCount();
-		for(int i=(int)(size-1);i>=0;i--) {
+		for(int i=size-1;i>=0;i--) {
 			sec=(DOCKSECTION)m_ppDockStacks[orgStyle].m_DockSection.m_ppPtr[i];
 			if((orgStyle==DockFloatControl.IDW_DOCKBAR_LEFT)||(orgStyle==DockFloatControl.IDW_DOCKBAR_RIGHT)) 
 				iSideLen=sec.m_rc.Right-sec.m_rc.Left-Window32AndCst.DOCKMINHW;
@@ -181,30 +181,30 @@ internal partial class CBaseFrame {
 		if(m_iCliWidth!=width) {
 			// A narrower client moves the right stack left by the same amount. Example: 800 to 700
 			// moves it by 100.
-			this.MoveSectionsInStack((byte)DockFloatControl.IDW_DOCKBAR_RIGHT,0,m_iCliWidth-width);
+			this.MoveSectionsInStack(DockFloatControl.IDW_DOCKBAR_RIGHT,0,m_iCliWidth-width);
 			ShrinkSecs(DockFloatControl.IDW_DOCKBAR_TOP,-32767,32767);
 			ShrinkSecs(DockFloatControl.IDW_DOCKBAR_BOTTOM,-32767,32767);
 		}
 		if(m_iCliHeight!=height) {
-			this.MoveSectionsInStack((byte)DockFloatControl.IDW_DOCKBAR_BOTTOM,0,m_iCliHeight-height);
+			this.MoveSectionsInStack(DockFloatControl.IDW_DOCKBAR_BOTTOM,0,m_iCliHeight-height);
 			ShrinkSecs(DockFloatControl.IDW_DOCKBAR_LEFT,-32767,32767);
 			ShrinkSecs(DockFloatControl.IDW_DOCKBAR_RIGHT,-32767,32767);
 		}
 
 		Rectangle rc=new System.Drawing.Rectangle(0,0,0,0);
-		rc.X=GetStackLimit((byte)DockFloatControl.IDW_DOCKBAR_LEFT,(byte)Window32AndCst.RIGHT_LIMIT);
-		rc.Y=GetStackLimit((byte)DockFloatControl.IDW_DOCKBAR_TOP,(byte)Window32AndCst.BOTTOM_LIMIT);
-		rc.Width=GetStackLimit((byte)DockFloatControl.IDW_DOCKBAR_RIGHT,(byte)Window32AndCst.LEFT_LIMIT)-rc.X;
-		rc.Height=GetStackLimit((byte)DockFloatControl.IDW_DOCKBAR_BOTTOM,(byte)Window32AndCst.TOP_LIMIT)-rc.Y;
+		rc.X=GetStackLimit(DockFloatControl.IDW_DOCKBAR_LEFT,Window32AndCst.RIGHT_LIMIT);
+		rc.Y=GetStackLimit(DockFloatControl.IDW_DOCKBAR_TOP,Window32AndCst.BOTTOM_LIMIT);
+		rc.Width=GetStackLimit(DockFloatControl.IDW_DOCKBAR_RIGHT,Window32AndCst.LEFT_LIMIT)-rc.X;
+		rc.Height=GetStackLimit(DockFloatControl.IDW_DOCKBAR_BOTTOM,Window32AndCst.TOP_LIMIT)-rc.Y;
 		int iLTChg=0;
 		int iRBChg=0;
 		if( (rc.Right<rc.Left)) {
-			Squeeze((byte)DockFloatControl.IDW_DOCKBAR_LEFT,rc.Right-rc.Left,ref iLTChg,ref iRBChg);
+			Squeeze(DockFloatControl.IDW_DOCKBAR_LEFT,rc.Right-rc.Left,ref iLTChg,ref iRBChg);
 			rc.X+=iLTChg;
 			rc.Width+=iRBChg-iLTChg;
 		}
 		if((rc.Bottom<rc.Top)) {
-			Squeeze((byte)DockFloatControl.IDW_DOCKBAR_TOP,rc.Bottom-rc.Top,ref iLTChg,ref iRBChg);
+			Squeeze(DockFloatControl.IDW_DOCKBAR_TOP,rc.Bottom-rc.Top,ref iLTChg,ref iRBChg);
 			rc.Y+=iLTChg;
 			rc.Height+=iRBChg-iLTChg;
 		}
@@ -279,10 +279,10 @@ internal partial class CBaseFrame {
 					if((pFloatDockBar.m_btCurDockStyle==DockFloatControl.IDW_DOCKBAR_LEFT)||
 						(pFloatDockBar.m_btCurDockStyle==DockFloatControl.IDW_DOCKBAR_RIGHT)) {	
 						iSizeChged=rc.Width;
-						btSides=(byte)DockFloatControl.IDW_DOCKBAR_TOP;
+						btSides=DockFloatControl.IDW_DOCKBAR_TOP;
 					} else {
 						iSizeChged=rc.Height;
-						btSides=(byte)DockFloatControl.IDW_DOCKBAR_LEFT;
+						btSides=DockFloatControl.IDW_DOCKBAR_LEFT;
 						// For horizontal stacks the removed span is turned into the same
 						// Top/Bottom form used for vertical stacks, so the ShrinkSecs calls below
 						// work the same for both.
@@ -366,11 +366,11 @@ internal partial class CBaseFrame {
 			if(iSecIndex==0) pNext=null;
 			else pNext=(DOCKSECTION)m_ppDockStacks[btDockStyle].m_DockSection.m_ppPtr[iSecIndex-1];
 			if((btDockStyle==DockFloatControl.IDW_DOCKBAR_LEFT)||(btDockStyle==DockFloatControl.IDW_DOCKBAR_RIGHT)) {
-				RemoveNeiSec((byte)DockFloatControl.IDW_DOCKBAR_TOP,pfsec,pNext);
-				RemoveNeiSec((byte)DockFloatControl.IDW_DOCKBAR_BOTTOM,pfsec,pNext);
+				RemoveNeiSec(DockFloatControl.IDW_DOCKBAR_TOP,pfsec,pNext);
+				RemoveNeiSec(DockFloatControl.IDW_DOCKBAR_BOTTOM,pfsec,pNext);
 			} else {
-				RemoveNeiSec((byte)DockFloatControl.IDW_DOCKBAR_LEFT,pfsec,pNext);
-				RemoveNeiSec((byte)DockFloatControl.IDW_DOCKBAR_RIGHT,pfsec,pNext);
+				RemoveNeiSec(DockFloatControl.IDW_DOCKBAR_LEFT,pfsec,pNext);
+				RemoveNeiSec(DockFloatControl.IDW_DOCKBAR_RIGHT,pfsec,pNext);
 			}
 		}
 	}
@@ -507,17 +507,17 @@ internal partial class CBaseFrame {
 		}
 		if(bNewSec) {
 			if(btDockStyle==DockFloatControl.IDW_DOCKBAR_BOTTOM) {
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_LEFT,pDockSec,pLocSec,false);
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_RIGHT,pDockSec,pLocSec,false);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_LEFT,pDockSec,pLocSec,false);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_RIGHT,pDockSec,pLocSec,false);
 			} else if(btDockStyle==DockFloatControl.IDW_DOCKBAR_TOP){			
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_LEFT,pDockSec,pLocSec,true);
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_RIGHT,pDockSec,pLocSec,true);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_LEFT,pDockSec,pLocSec,true);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_RIGHT,pDockSec,pLocSec,true);
 			} else if(btDockStyle==DockFloatControl.IDW_DOCKBAR_LEFT){
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_TOP,pDockSec,pLocSec,true);
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_BOTTOM,pDockSec,pLocSec,true);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_TOP,pDockSec,pLocSec,true);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_BOTTOM,pDockSec,pLocSec,true);
 			} else {
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_TOP,pDockSec,pLocSec,false);
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_BOTTOM,pDockSec,pLocSec,false);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_TOP,pDockSec,pLocSec,false);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_BOTTOM,pDockSec,pLocSec,false);
 			}
 		}
 		if(bOldSec)	{
@@ -579,7 +579,7 @@ internal partial class CBaseFrame {
 			}
 		}
 		if(m_ppPinSections[btDockStyle]!=null) {
-			iSecIndex=GetSecIndex(btDockStyle,(DOCKSECTION)m_ppPinSections[btDockStyle]);
+			iSecIndex=GetSecIndex(btDockStyle,m_ppPinSections[btDockStyle]);
 			if(!m_ppPinSections[btDockStyle].m_bVisible)
 				AddPinSection(btDockStyle,iSecIndex,PINSECTIONWH);
 		} else {
@@ -618,10 +618,10 @@ internal partial class CBaseFrame {
 			if((btDockStyle==DockFloatControl.IDW_DOCKBAR_LEFT)||
 				(btDockStyle==DockFloatControl.IDW_DOCKBAR_RIGHT)) {	
 				iSizeChged=rc.Width;
-				btSides=(byte)DockFloatControl.IDW_DOCKBAR_TOP;
+				btSides=DockFloatControl.IDW_DOCKBAR_TOP;
 			} else {
 				iSizeChged=rc.Height;
-				btSides=(byte)DockFloatControl.IDW_DOCKBAR_LEFT;
+				btSides=DockFloatControl.IDW_DOCKBAR_LEFT;
 				rc.Y=rc.Left;
 				rc.Height=rc.Right-rc.Y;
 			}
@@ -655,11 +655,11 @@ internal partial class CBaseFrame {
 		if(isecindex==0) pNext=null;
 		else pNext=(DOCKSECTION)m_ppDockStacks[btDockStyle].m_DockSection.m_ppPtr[isecindex-1];
 		if((btDockStyle==DockFloatControl.IDW_DOCKBAR_LEFT)||(btDockStyle==DockFloatControl.IDW_DOCKBAR_RIGHT)) {
-			RemoveNeiSec((byte)DockFloatControl.IDW_DOCKBAR_TOP,pPinSec,pNext);
-			RemoveNeiSec((byte)DockFloatControl.IDW_DOCKBAR_BOTTOM,pPinSec,pNext);
+			RemoveNeiSec(DockFloatControl.IDW_DOCKBAR_TOP,pPinSec,pNext);
+			RemoveNeiSec(DockFloatControl.IDW_DOCKBAR_BOTTOM,pPinSec,pNext);
 		} else {
-			RemoveNeiSec((byte)DockFloatControl.IDW_DOCKBAR_LEFT,pPinSec,pNext);
-			RemoveNeiSec((byte)DockFloatControl.IDW_DOCKBAR_RIGHT,pPinSec,pNext);
+			RemoveNeiSec(DockFloatControl.IDW_DOCKBAR_LEFT,pPinSec,pNext);
+			RemoveNeiSec(DockFloatControl.IDW_DOCKBAR_RIGHT,pPinSec,pNext);
 		}
 	}	
 	/// <summary>
@@ -716,17 +716,17 @@ internal partial class CBaseFrame {
 		}
 		if(bNewSec) {
 			if(btDockStyle==DockFloatControl.IDW_DOCKBAR_BOTTOM) {
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_LEFT,pSec,pLocSec,false);
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_RIGHT,pSec,pLocSec,false);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_LEFT,pSec,pLocSec,false);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_RIGHT,pSec,pLocSec,false);
 			} else if(btDockStyle==DockFloatControl.IDW_DOCKBAR_TOP){			
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_LEFT,pSec,pLocSec,true);
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_RIGHT,pSec,pLocSec,true);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_LEFT,pSec,pLocSec,true);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_RIGHT,pSec,pLocSec,true);
 			} else if(btDockStyle==DockFloatControl.IDW_DOCKBAR_LEFT){
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_TOP,pSec,pLocSec,true);
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_BOTTOM,pSec,pLocSec,true);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_TOP,pSec,pLocSec,true);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_BOTTOM,pSec,pLocSec,true);
 			} else {
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_TOP,pSec,pLocSec,false);
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_BOTTOM,pSec,pLocSec,false);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_TOP,pSec,pLocSec,false);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_BOTTOM,pSec,pLocSec,false);
 			}
 		}
 		MoveSection(pSec,btDockStyle,iSecIndex,false,iWH,iWH,null,true);
@@ -768,8 +768,8 @@ internal partial class CBaseFrame {
 		if(bMoveMySelf&&psec!=null&&psec is ToolBarDOCKSECTION&&!(psec is CPinDOCKSECTION)) {
 			if(btSecIndex-1>=0) pLTDockSec=(DOCKSECTION)m_ppDockStacks[btDockStyle].m_DockSection.m_ppPtr[btSecIndex-1];
 			iStackPos=GetStackDisplayHW(btDockStyle,pLTDockSec);
-			if(!bHOrVDock) iTmp=(byte)DockFloatControl.IDW_DOCKBAR_TOP;
-			else iTmp=(byte)DockFloatControl.IDW_DOCKBAR_LEFT;
+			if(!bHOrVDock) iTmp=DockFloatControl.IDW_DOCKBAR_TOP;
+			else iTmp=DockFloatControl.IDW_DOCKBAR_LEFT;
 			iLTPos=GetStackDisplayHW(iTmp,psec.m_pLTSection);
 			iRBPos=GetStackDisplayHW(((byte)(iTmp+2)),psec.m_pRBSection);
 		
@@ -829,7 +829,7 @@ internal partial class CBaseFrame {
 					newRC.Width=iDif-newRC.X;
 					iDif=m_rcLeftOver.Right-m_rcLeftOver.Left-(newRC.Right+psec.GetWH());
 				}
-				if(iDif<0) Squeeze((byte)DockFloatControl.IDW_DOCKBAR_LEFT,iDif,ref  iLTChg,ref  iRBChg);
+				if(iDif<0) Squeeze(DockFloatControl.IDW_DOCKBAR_LEFT,iDif,ref  iLTChg,ref  iRBChg);
 			}
 		} else {
 			iDif=m_rcLeftOver.Bottom-m_rcLeftOver.Top-(newRC.Bottom+psec.GetWH());
@@ -840,14 +840,14 @@ internal partial class CBaseFrame {
 					newRC.Height=iDif-newRC.Y;
 					iDif=m_rcLeftOver.Bottom-m_rcLeftOver.Top-(newRC.Bottom+psec.GetWH());
 				}
-				if(iDif<0)Squeeze((byte)DockFloatControl.IDW_DOCKBAR_TOP,iDif,ref iLTChg,ref  iRBChg);
+				if(iDif<0)Squeeze(DockFloatControl.IDW_DOCKBAR_TOP,iDif,ref iLTChg,ref  iRBChg);
 			}
 		}
 
 		if(btSecIndex-1>=0) pLTDockSec=(DOCKSECTION)m_ppDockStacks[btDockStyle].m_DockSection.m_ppPtr[btSecIndex-1];
 		iStackPos=GetStackDisplayHW(btDockStyle,pLTDockSec);
-		if(!bHOrVDock) iTmp=(byte)DockFloatControl.IDW_DOCKBAR_TOP;
-		else iTmp=(byte)DockFloatControl.IDW_DOCKBAR_LEFT;
+		if(!bHOrVDock) iTmp=DockFloatControl.IDW_DOCKBAR_TOP;
+		else iTmp=DockFloatControl.IDW_DOCKBAR_LEFT;
 		iLTPos=GetStackDisplayHW(iTmp,psec.m_pLTSection);
 		iRBPos=GetStackDisplayHW(((byte)(iTmp+2)),psec.m_pRBSection);
 		
@@ -903,8 +903,8 @@ internal partial class CBaseFrame {
 				if(pBlock.pfloatdockbar.m_bGeneric)	pBlock.pfloatdockbar.OnSize();
 			} else {
 				
-				ShrinkBlock(pBlock,newRC,(byte)DockFloatControl.IDW_DOCKBAR_TOP);
-				ShrinkBlock(pBlock,newRC,(byte)DockFloatControl.IDW_DOCKBAR_LEFT);
+				ShrinkBlock(pBlock,newRC,DockFloatControl.IDW_DOCKBAR_TOP);
+				ShrinkBlock(pBlock,newRC,DockFloatControl.IDW_DOCKBAR_LEFT);
 			}
 		} else if(bMoveMySelf) {
 				psec.refreshDockWindow(null,newRC);
@@ -919,8 +919,8 @@ internal partial class CBaseFrame {
 		MoveSectionsInStack(btDockStyle,btSecIndex+1,iRLDif);
 		byte btAdjustSides;
 		if(btDockStyle==DockFloatControl.IDW_DOCKBAR_LEFT||btDockStyle==DockFloatControl.IDW_DOCKBAR_RIGHT)
-			btAdjustSides=(byte)DockFloatControl.IDW_DOCKBAR_TOP;
-		else btAdjustSides=(byte)DockFloatControl.IDW_DOCKBAR_LEFT;
+			btAdjustSides=DockFloatControl.IDW_DOCKBAR_TOP;
+		else btAdjustSides=DockFloatControl.IDW_DOCKBAR_LEFT;
 		ShrinkSecs(btAdjustSides,iLTCorner,iRBCorner);
 		ShrinkSecs((byte)(btAdjustSides+2),iLTCorner,iRBCorner);
 		this.AdjustLeftOver();
@@ -1123,17 +1123,17 @@ internal partial class CBaseFrame {
 		}
 		if(bNewSec)	{
 			if(iDockStyle==DockFloatControl.IDW_DOCKBAR_BOTTOM) {
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_LEFT,pDockSec,pLocSec,false);
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_RIGHT,pDockSec,pLocSec,false);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_LEFT,pDockSec,pLocSec,false);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_RIGHT,pDockSec,pLocSec,false);
 			} else if(iDockStyle==DockFloatControl.IDW_DOCKBAR_TOP){			
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_LEFT,pDockSec,pLocSec,true);
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_RIGHT,pDockSec,pLocSec,true);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_LEFT,pDockSec,pLocSec,true);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_RIGHT,pDockSec,pLocSec,true);
 			} else if(iDockStyle==DockFloatControl.IDW_DOCKBAR_LEFT){
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_TOP,pDockSec,pLocSec,true);
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_BOTTOM,pDockSec,pLocSec,true);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_TOP,pDockSec,pLocSec,true);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_BOTTOM,pDockSec,pLocSec,true);
 			} else {
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_TOP,pDockSec,pLocSec,false);
-				ChangeNeibor((byte)DockFloatControl.IDW_DOCKBAR_BOTTOM,pDockSec,pLocSec,false);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_TOP,pDockSec,pLocSec,false);
+				ChangeNeibor(DockFloatControl.IDW_DOCKBAR_BOTTOM,pDockSec,pLocSec,false);
 			}
 		}
 		if(bNew) {
@@ -1221,10 +1221,10 @@ internal partial class CBaseFrame {
 	/// </summary>
 	public void AdjustLeftOver() {
 		Rectangle rc=new Rectangle(0,0,0,0);
-		rc.X=GetStackLimit((byte)DockFloatControl.IDW_DOCKBAR_LEFT,(byte)Window32AndCst.RIGHT_LIMIT);
-		rc.Y=GetStackLimit((byte)DockFloatControl.IDW_DOCKBAR_TOP,(byte)Window32AndCst.BOTTOM_LIMIT);
-		rc.Width=GetStackLimit((byte)DockFloatControl.IDW_DOCKBAR_RIGHT,(byte)Window32AndCst.LEFT_LIMIT)-rc.X;
-		rc.Height=GetStackLimit((byte)DockFloatControl.IDW_DOCKBAR_BOTTOM,(byte)Window32AndCst.TOP_LIMIT)-rc.Y;
+		rc.X=GetStackLimit(DockFloatControl.IDW_DOCKBAR_LEFT,Window32AndCst.RIGHT_LIMIT);
+		rc.Y=GetStackLimit(DockFloatControl.IDW_DOCKBAR_TOP,Window32AndCst.BOTTOM_LIMIT);
+		rc.Width=GetStackLimit(DockFloatControl.IDW_DOCKBAR_RIGHT,Window32AndCst.LEFT_LIMIT)-rc.X;
+		rc.Height=GetStackLimit(DockFloatControl.IDW_DOCKBAR_BOTTOM,Window32AndCst.TOP_LIMIT)-rc.Y;
 		m_rcLeftOver=rc;
 
 		if(m_bDockMany&&m_UserControl!=null&&m_UserControl is Form&&m_LeftOverControl==null) {
@@ -1259,11 +1259,11 @@ internal partial class CBaseFrame {
 		byte btDkStyle=pChgSec.m_pSliderWnd.m_btDockStyle;
 		int iSecIndex=GetSecIndex(btDkStyle,pChgSec);
 		if(btDkStyle==DockFloatControl.IDW_DOCKBAR_LEFT || btDkStyle==DockFloatControl.IDW_DOCKBAR_RIGHT )	{
-			btAdjustSides=(byte)DockFloatControl.IDW_DOCKBAR_TOP;
+			btAdjustSides=DockFloatControl.IDW_DOCKBAR_TOP;
 			iLimitLT=rc.Top;
 			iLimitRB=rc.Bottom;
 		} else {
-			btAdjustSides=(byte)DockFloatControl.IDW_DOCKBAR_LEFT;
+			btAdjustSides=DockFloatControl.IDW_DOCKBAR_LEFT;
 			iLimitLT=rc.Left;
 			iLimitRB=rc.Right;
 		}
@@ -1509,7 +1509,7 @@ internal partial class CBaseFrame {
 				int iLimitLT,iLimitRB;
 				Rectangle rcSlider=psec.m_rc;
 				if(btDockStyle==DockFloatControl.IDW_DOCKBAR_RIGHT||btDockStyle==DockFloatControl.IDW_DOCKBAR_LEFT) {
-					btLTRBSides=(byte)DockFloatControl.IDW_DOCKBAR_TOP;
+					btLTRBSides=DockFloatControl.IDW_DOCKBAR_TOP;
 					iLimitLT=psec.m_rc.Top;
 					iLimitRB=psec.m_rc.Bottom;
 					rcSlider.Width=0;
@@ -1518,7 +1518,7 @@ internal partial class CBaseFrame {
 				} else {
 
 					rcSlider.Height=0;
-					btLTRBSides=(byte)DockFloatControl.IDW_DOCKBAR_LEFT;
+					btLTRBSides=DockFloatControl.IDW_DOCKBAR_LEFT;
 					iLimitLT=psec.m_rc.Left;
 					iLimitRB=psec.m_rc.Right;
 					if(btDockStyle==DockFloatControl.IDW_DOCKBAR_TOP) rcSlider.Y=psec.m_rc.Bottom;
@@ -1660,7 +1660,7 @@ internal partial class CBaseFrame {
 		if(pContext.m_pBar!=null&&pContext.m_pBar==pOldFlag) {
 			pContext.m_btDockStyle=255;
 			fmoved=true;
-			if(!PtInRect(rclft,ptMove)) return (byte)pContext.m_btDockStyle;
+			if(!PtInRect(rclft,ptMove)) return pContext.m_btDockStyle;
 		}
 		if(!fmoved&&btAlign!=255&&(btAlign+1)%2==0) {
 			pContext.m_btDockStyle=(byte)(btAlign/2);
@@ -1765,23 +1765,23 @@ internal partial class CBaseFrame {
 		byte btAlign = 255;
 		if(PtInRect(pRect,ptMove)) {
 			if(ptMove.X-pRect.Left>0&&ptMove.X-pRect.Left<=Window32AndCst.CANDOCKHW) 
-				btAlign=(byte)Window32AndCst.IDW_ALIGN_LEFT_INSIDE;
+				btAlign=Window32AndCst.IDW_ALIGN_LEFT_INSIDE;
 			else if(ptMove.Y-pRect.Top>0&&ptMove.Y-pRect.Top<=Window32AndCst.CANDOCKHW) 
-				btAlign=(byte)Window32AndCst.IDW_ALIGN_TOP_INSIDE;
+				btAlign=Window32AndCst.IDW_ALIGN_TOP_INSIDE;
 			else if(ptMove.X-pRect.Right<0&&ptMove.X-pRect.Right>=-Window32AndCst.CANDOCKHW) 
-				btAlign=(byte)Window32AndCst.IDW_ALIGN_RIGHT_INSIDE;
+				btAlign=Window32AndCst.IDW_ALIGN_RIGHT_INSIDE;
 			else if(ptMove.Y-pRect.Bottom<0&&ptMove.Y-pRect.Bottom>=-Window32AndCst.CANDOCKHW) 
-				btAlign=(byte)Window32AndCst.IDW_ALIGN_BOTTOM_INSIDE;
+				btAlign=Window32AndCst.IDW_ALIGN_BOTTOM_INSIDE;
 		} else if(ptMove.Y>pRect.Top&&ptMove.Y<pRect.Bottom) {
 			if(ptMove.X-pRect.Left<0&&ptMove.X-pRect.Left>=-Window32AndCst.CANDOCKHW) 
-				btAlign=(byte)Window32AndCst.IDW_ALIGN_LEFT_OUTSIDE;
+				btAlign=Window32AndCst.IDW_ALIGN_LEFT_OUTSIDE;
 			else if(ptMove.X-pRect.Right>0&&ptMove.X-pRect.Right<=Window32AndCst.CANDOCKHW) 
-				btAlign=(byte)Window32AndCst.IDW_ALIGN_RIGHT_OUTSIDE;
+				btAlign=Window32AndCst.IDW_ALIGN_RIGHT_OUTSIDE;
 		} else if(ptMove.X>pRect.Left&&ptMove.X<pRect.Right) {
 			if(ptMove.Y-pRect.Top<0&&ptMove.Y-pRect.Top>=-Window32AndCst.CANDOCKHW) 
-				btAlign=(byte)Window32AndCst.IDW_ALIGN_TOP_OUTSIDE;
+				btAlign=Window32AndCst.IDW_ALIGN_TOP_OUTSIDE;
 			else if(ptMove.Y-pRect.Bottom>0&&ptMove.Y-pRect.Bottom<=Window32AndCst.CANDOCKHW) 
-				btAlign=(byte)Window32AndCst.IDW_ALIGN_BOTTOM_OUTSIDE;
+				btAlign=Window32AndCst.IDW_ALIGN_BOTTOM_OUTSIDE;
 		}
 		return btAlign;
 	}
