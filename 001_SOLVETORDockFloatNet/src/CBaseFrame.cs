@@ -62,9 +62,8 @@ internal partial class CBaseFrame {
 	/// shortened to fit.
 	/// </summary>
 	static public void RelayoutTabs(CArrayPtr pTabs,Control Ctrl,System.Drawing.Font hFont,byte btDockStyle,int iBegin) {
-		int iSize=pTabs.GetCount();
 		// An empty tab list returns before any Graphics is created, so nothing is measured.
-		if(iSize<=0) return;
+		if(pTabs.GetCount()<=0) return;
 		System.Drawing.Size retsize=new System.Drawing.Size();
 		System.Drawing.Rectangle rc=new System.Drawing.Rectangle();
 		rc=Ctrl.ClientRectangle;
@@ -237,8 +236,7 @@ internal partial class CBaseFrame {
 	/// </summary>
 	internal void InitWorkArea() {
 		m_rcWorkArea=SystemInformation.WorkingArea;
-		int monitors=SystemInformation.MonitorCount;
-		if(monitors>1) m_rcWorkArea=SystemInformation.VirtualScreen;
+		if(SystemInformation.MonitorCount>1) m_rcWorkArea=SystemInformation.VirtualScreen;
 	}	
 	/// <summary>
 	/// Detaches pBar from this frame's layout but keeps a placeholder, so a later dock can put it
@@ -257,10 +255,9 @@ internal partial class CBaseFrame {
 			int iSize=m_ppDockStacks[i].m_DockSection.GetCount();
 			for(int j=0;j<iSize;j++) {
 				DOCKSECTION psec=(DOCKSECTION)m_ppDockStacks[i].m_DockSection.m_ppPtr[j];
-				bool bRt=MarkRemoveBlock(psec.m_pDockState,pBar);
 				// Stops at the first block that matched. A bar is recorded in at most one block
 				// per frame.
-				if(bRt) return true;
+				if(MarkRemoveBlock(psec.m_pDockState,pBar)) return true;
 			}
 		}
 		return false;
@@ -376,8 +373,7 @@ internal partial class CBaseFrame {
 			// keyboard focus.
 			if(!bNC) {
 				if(bSet) {
-					int ihwnd=Window32AndCst.GetFocus();
-					ctl=Control.FromHandle((IntPtr)ihwnd);
+					ctl=Control.FromHandle((IntPtr)Window32AndCst.GetFocus());
 				
 					while(ctl!=null) {
 						if((ctl is DockFloatControl)||(ctl is SizeWnd )) {
@@ -627,8 +623,7 @@ internal partial class CBaseFrame {
 					if(iSecID!=0) {
 						pDockStyle[0]=dockStyle; pSecIndex[0]=iIndex;
 						ppBlock[0]=block; ppFrame[0]=this;
-						int ret=dwMisc&Window32AndCst.FDVISIBLEMASK;
-						if(ret!=0) return true;
+						if((dwMisc&Window32AndCst.FDVISIBLEMASK)!=0) return true;
 						else return false;
 					} else {
 						// Section ID 0 bars can be both docked here and inside a floating frame.
@@ -643,8 +638,7 @@ internal partial class CBaseFrame {
 							ppBlock[1]=block; ppFrame[1]=this;
 						}
 						FindWindowFromMiniFrames(pBar,szWindow,ppBlock,pDockStyle,pSecIndex,ppFrame,ref dwMisc,pPersistInfo);
-						int ret=dwMisc&Window32AndCst.FDVISIBLEMASK;
-						if(ret!=0) return true;
+						if((dwMisc&Window32AndCst.FDVISIBLEMASK)!=0) return true;
 						else return false;
 					}
 	
@@ -657,15 +651,12 @@ internal partial class CBaseFrame {
 		}
 		if(iSecID!=0) {
 
-			int ret=dwMisc&Window32AndCst.FDVISIBLEMASK;
-
-			if(ret!=0) return true;
+			if((dwMisc&Window32AndCst.FDVISIBLEMASK)!=0) return true;
 			else return false;
 			
 		}
 		FindWindowFromMiniFrames(pBar,szWindow,ppBlock,pDockStyle,pSecIndex,ppFrame,ref dwMisc,pPersistInfo);
-		int ret1=dwMisc&Window32AndCst.FDVISIBLEMASK;
-		if(ret1!=0) return true;
+		if((dwMisc&Window32AndCst.FDVISIBLEMASK)!=0) return true;
 		else return false;
 	}
 	

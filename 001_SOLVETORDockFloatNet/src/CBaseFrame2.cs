@@ -356,11 +356,9 @@ internal partial class CBaseFrame {
 			m_ppDockStacks[btDockStyle].m_DockSection.RemoveAt(iSecIndex);
 			DOCKSECTION secTmp;
 			int i;
-			CDockBlock pTmpBlck;
 			for(i=iSecIndex;i<m_ppDockStacks[btDockStyle].m_DockSection.GetCount();i++) {
 				secTmp=(DOCKSECTION)m_ppDockStacks[btDockStyle].m_DockSection.m_ppPtr[i];
-				pTmpBlck=secTmp.m_pDockState;
-				SetSecIndex(pTmpBlck,i);
+				SetSecIndex(secTmp.m_pDockState,i);
 			}
 			DOCKSECTION pNext;
 			if(iSecIndex==0) pNext=null;
@@ -645,11 +643,9 @@ internal partial class CBaseFrame {
 		m_ppPinSections[btDockStyle]=null;
 		m_ppDockStacks[btDockStyle].m_DockSection.RemoveAt(isecindex);
 		int i;
-		CDockBlock pBlck;			
 		for(i=isecindex;i<m_ppDockStacks[btDockStyle].m_DockSection.GetCount();i++) {
 			tmpsec=(DOCKSECTION)m_ppDockStacks[btDockStyle].m_DockSection.m_ppPtr[i];
-			pBlck=tmpsec.m_pDockState;
-			SetSecIndex(pBlck,i);
+			SetSecIndex(tmpsec.m_pDockState,i);
 		}
 		DOCKSECTION pNext;
 		if(isecindex==0) pNext=null;
@@ -1880,10 +1876,7 @@ internal partial class CBaseFrame {
 		if(pContext.m_pBar.m_pCurDockFrame!=this) return true;
 		Rectangle rcCapRect=new Rectangle(0,0,0,0);
 		if(PtInRect(prcfloat,ptMove)&&pContext.m_bGeneral) {		
-			Rectangle rcTmp=new Rectangle(0,0,0,0);
-			rcTmp=pContext.m_pBar.m_DragLabel.ClientRectangle;
-			
-			rcCapRect=rcTmp;
+			rcCapRect=pContext.m_pBar.m_DragLabel.ClientRectangle;
 			bool bPtInCapArea=PtInRect(rcCapRect,ptMove);
 			bool fInTab=pContext.m_pBar.m_pCurBlock.IfInTab(ptMove);
 			if(bPtInCapArea||fInTab) { 
