@@ -302,9 +302,9 @@ internal partial class CBaseFrame {
 	/// </summary>
 	internal	bool HandleKeyInputFilter(ref Message m) {	
 		int msgID=m.Msg;
-		// WParam 18 is the Alt virtual key. Pressing Alt inside a docked SizeWnd, or outside any
+		// Keys.Menu is the Alt key. Pressing Alt inside a docked SizeWnd, or outside any
 		// dock container, moves focus back to the main control so its menu gets the keystroke.
-		if(18==m.WParam.ToInt32()) { // handle Alt key active bar
+		if((int)Keys.Menu==m.WParam.ToInt32()) { // handle Alt key active bar
 			Control parent=GetTopParentOfActive( Control.FromHandle(m.HWnd));
 			if((parent is SizeWnd) || (parent==null)) m_UserControl.Focus();
 		} else if(msgID==Window32AndCst.WM_KEYUP) {
@@ -315,10 +315,9 @@ internal partial class CBaseFrame {
 		}
 
 		if(m.Msg==Window32AndCst.WM_KEYDOWN||m.Msg==Window32AndCst.WM_SYSKEYDOWN) {
-			// 17 and 16 are the Control and Shift virtual keys. They only set flags and never
-			// trigger a lookup themselves.
-			if(m.WParam.ToInt32()==17) m_bHasControlKey=true;
-			else if(m.WParam.ToInt32()==16) m_bHasShiftKey=true;
+			// The Control and Shift keys only set flags and never trigger a lookup themselves.
+			if(m.WParam.ToInt32()==(int)Keys.ControlKey) m_bHasControlKey=true;
+			else if(m.WParam.ToInt32()==(int)Keys.ShiftKey) m_bHasShiftKey=true;
 			else if(!m_bInSendCmd) {
 				m_bInSendCmd=true;
 				Control parent=GetTopParentOfActive(Control.FromHandle(m.HWnd));
@@ -1099,10 +1098,10 @@ internal partial class CBaseFrame {
 		// Clamps saved neighbour indices on the four stacks so they match the real section counts
 		// and stay in order.
 		if(m_bDockMany) {
-			ValidateNeibors(0,1,true,true);
-			ValidateNeibors(0,3,false,true);
-			ValidateNeibors(2,1,true,false);
-			ValidateNeibors(2,3,false,false);
+			ValidateNeibors(DockFloatControl.IDW_DOCKBAR_LEFT,DockFloatControl.IDW_DOCKBAR_TOP,true,true);
+			ValidateNeibors(DockFloatControl.IDW_DOCKBAR_LEFT,DockFloatControl.IDW_DOCKBAR_BOTTOM,false,true);
+			ValidateNeibors(DockFloatControl.IDW_DOCKBAR_RIGHT,DockFloatControl.IDW_DOCKBAR_TOP,true,false);
+			ValidateNeibors(DockFloatControl.IDW_DOCKBAR_RIGHT,DockFloatControl.IDW_DOCKBAR_BOTTOM,false,false);
 		}
 		int iSecsIn1Arr;
 		bool bLeft;
