@@ -287,8 +287,8 @@ internal partial class CBaseFrame {
 			if((int)subItem.Shortcut==iKey) {
 				// The native command ID is read through the parent menu's handle and position i.
 				// This is why the parent menu is passed down with each level.
-				int ret=Window32AndCst.GetMenuItemID(mParent,i);
-				Window32AndCst.SendMessage(m_UserControl.Handle.ToInt32(),Window32AndCst.WM_COMMAND,ret,0);
+				int iCmdID=Window32AndCst.GetMenuItemID(mParent,i);
+				Window32AndCst.SendMessage(m_UserControl.Handle.ToInt32(),Window32AndCst.WM_COMMAND,iCmdID,0);
 				return true;
 			}
 			if(this.CheckMatchMenomic(subItem,subItem.MenuItems,iKey)) return true;
@@ -824,7 +824,7 @@ internal partial class CBaseFrame {
 		dfio.Save(null,"WINDOWMAXY",winplace.ptMaxPosition.iy);
 
 		for(int i=0;i<4;i++) {
-			int itmp=0;
+			int iSecNo=0;
 			int iLow=0;
 			int iHigh=0;
 			// Left and right sections record neighbours on the top (1) and bottom (3) stacks. Top
@@ -842,9 +842,9 @@ internal partial class CBaseFrame {
 			int len=m_ppDockStacks[i].m_DockSection.GetCount();
 			for(int k=0;k<len;k++) {
 				DOCKSECTION sec=(DOCKSECTION)m_ppDockStacks[i].m_DockSection.m_ppPtr[k];
-				// itmp carries the running index across sections, so each section's children are
+				// iSecNo carries the running index across sections, so each section's children are
 				// numbered after the previous section's.
-				itmp=sec.SaveStates(this,oneSec,itmp,iLow,iHigh);
+				iSecNo=sec.SaveStates(this,oneSec,iSecNo,iLow,iHigh);
 			}	
 			oneSec.End("SECTIONNONE");
 		}

@@ -266,8 +266,8 @@ internal partial class CBaseFrame {
 			pfsec.GetRemoveRect(pFloatDockBar,ref rc);
 			rc=m_UserControl.RectangleToClient(rc);
 			// Removing one tab of several keeps the block, so nothing is re-laid out.
-			bool bBlockRemoved=pFloatDockBar.m_pCurBlock.RemoveFromTab(pFloatDockBar);
-			if(!bBlockRemoved) {
+			bool bTabsLeft=pFloatDockBar.m_pCurBlock.RemoveFromTab(pFloatDockBar);
+			if(!bTabsLeft) {
 				pFloatDockBar.m_pCurBlock.bempty=true;
 				bAdjust=pfsec.AdjustBlock(this,pFloatDockBar.m_pCurBlock,rc);
 			}
@@ -1600,7 +1600,7 @@ internal partial class CBaseFrame {
 		rcfloat=pContext.m_rcWindow;
 		int height=rcfloat.Height;
 		int width=rcfloat.Width;
-		int itmp=(width<height)?width:height;
+		int iSmallDim=(width<height)?width:height;
 		pContext.m_bNewSec=false;
 		pShowSize.Width=width;
 		pShowSize.Height=height;
@@ -1616,7 +1616,7 @@ internal partial class CBaseFrame {
 		{
 			
 			pContext.m_btDockStyle = (byte)(btAlign/2);
-			pCheckInterface.GetSize(ref pShowSize,itmp,ref rcMainFrame,false);
+			pCheckInterface.GetSize(ref pShowSize,iSmallDim,ref rcMainFrame,false);
 			pContext.m_bNewSec = true;
 			GetDockLeftTop(pContext,ref rcMainFrame,ref pShowSize);
 			return (byte)(btAlign/2);
@@ -1627,7 +1627,7 @@ internal partial class CBaseFrame {
 		int iMarkIndex=0;
 		btAlign=255;
 		for(int i=0;i<4;i++) {
-			byte ifalign=this.CheckDockCondition(pContext,(byte)i,ptMove,ref pShowSize,itmp,out pDockWindow,ref iMarkIndex);
+			byte ifalign=this.CheckDockCondition(pContext,(byte)i,ptMove,ref pShowSize,iSmallDim,out pDockWindow,ref iMarkIndex);
 			if(ifalign!= 255) {
 				// Odd alignment inside a section, or a new-section mark, wins at once. The first
 				// other hit is kept only as a fallback.
@@ -1660,13 +1660,13 @@ internal partial class CBaseFrame {
 		}
 		if(!fmoved&&btAlign!=255&&(btAlign+1)%2==0) {
 			pContext.m_btDockStyle=(byte)(btAlign/2);
-			if(pOldFlag!=null) pCheckInterface.GetSize(ref pShowSize,itmp,ref rcMainFrame,true);
+			if(pOldFlag!=null) pCheckInterface.GetSize(ref pShowSize,iSmallDim,ref rcMainFrame,true);
 			else {
 
 				rcMainFrame.X=rcMainFrame.Y=0;
 				rcMainFrame.Width=pShowSize.Width;
 				rcMainFrame.Height=pShowSize.Height;
-				pCheckInterface.GetSize(ref pShowSize,itmp,ref rcMainFrame,false);
+				pCheckInterface.GetSize(ref pShowSize,iSmallDim,ref rcMainFrame,false);
 
 			}
 			pCheckInterface.SaveParm((byte)oldsides,pOldFlag,(byte)(btAlign/2));
@@ -1674,7 +1674,7 @@ internal partial class CBaseFrame {
 			btAlign=AlignRect(ref rclft,ptMove);
 			if(btAlign!=255) {
 				pContext.m_btDockStyle=(byte)(btAlign/2);
-				pCheckInterface.GetSize(ref pShowSize,itmp,ref m_rcLeftOver,false);
+				pCheckInterface.GetSize(ref pShowSize,iSmallDim,ref m_rcLeftOver,false);
 			}
 			if(btAlign!=255&&(btAlign+1)%2==0) {
 				pContext.m_iSecIndex=-1;
