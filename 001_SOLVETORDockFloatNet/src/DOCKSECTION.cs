@@ -159,8 +159,8 @@ namespace SOLVETOR.DockFloatNet
                     // The centre comes from the rectangle as it was before the span is recomputed
                     // below. The limit test uses this old position.
                     iCenter = (m_rc.Top + m_rc.Bottom) / 2;
-                    iSecTopLeft = pFrame.GetStackDisplayHW((byte)DockFloatControl.IDW_DOCKBAR_LEFT, m_pLTSection);
-                    iSecBottomRight = pFrame.GetStackDisplayHW((byte)DockFloatControl.IDW_DOCKBAR_RIGHT, m_pRBSection);
+                    iSecTopLeft = pFrame.GetStackDisplayHW(DockFloatControl.IDW_DOCKBAR_LEFT, m_pLTSection);
+                    iSecBottomRight = pFrame.GetStackDisplayHW(DockFloatControl.IDW_DOCKBAR_RIGHT, m_pRBSection);
 
                     // The span lies between the left and right stacks. With a client width of
                     // 1000, a left stack of 200 and a right stack of 150, X is client X plus 200
@@ -170,8 +170,8 @@ namespace SOLVETOR.DockFloatNet
                 else
                 {
                     iCenter = (m_rc.Left + m_rc.Right) / 2;
-                    iSecTopLeft = pFrame.GetStackDisplayHW((byte)DockFloatControl.IDW_DOCKBAR_TOP, m_pLTSection);
-                    iSecBottomRight = pFrame.GetStackDisplayHW((byte)DockFloatControl.IDW_DOCKBAR_BOTTOM, m_pRBSection);
+                    iSecTopLeft = pFrame.GetStackDisplayHW(DockFloatControl.IDW_DOCKBAR_TOP, m_pLTSection);
+                    iSecBottomRight = pFrame.GetStackDisplayHW(DockFloatControl.IDW_DOCKBAR_BOTTOM, m_pRBSection);
 
                     m_rc.Y = rcclient.Top + iSecTopLeft;
                     m_rc.Height = rcclient.Height - iSecBottomRight - iSecTopLeft;
@@ -188,10 +188,10 @@ namespace SOLVETOR.DockFloatNet
 
                 if (btDockStyle == DockFloatControl.IDW_DOCKBAR_TOP ||
                                  btDockStyle == DockFloatControl.IDW_DOCKBAR_BOTTOM)
-                    btMove = (byte)DockFloatControl.IDW_DOCKBAR_LEFT;
+                    btMove = DockFloatControl.IDW_DOCKBAR_LEFT;
                 else if (btDockStyle == DockFloatControl.IDW_DOCKBAR_LEFT ||
                                  btDockStyle == DockFloatControl.IDW_DOCKBAR_RIGHT)
-                    btMove = (byte)DockFloatControl.IDW_DOCKBAR_TOP;
+                    btMove = DockFloatControl.IDW_DOCKBAR_TOP;
                 // iChange is always zero on return, because ShrinkBlock clears it.
                 ShrinkBlock(pFrame, btMove, ref iChange);  // not dependent on judgement.
                 if (btDockStyle == DockFloatControl.IDW_DOCKBAR_TOP ||
@@ -454,7 +454,7 @@ namespace SOLVETOR.DockFloatNet
                         {
                             oldRC.Y -= cx; oldRC.Height += cx;
                         }
-                        pFrame.ShrinkBlock(pTmpChild.pparent, oldRC, (byte)Window32AndCst.TOP_MOVE);
+                        pFrame.ShrinkBlock(pTmpChild.pparent, oldRC, Window32AndCst.TOP_MOVE);
                     }
                     else
                     {
@@ -467,7 +467,7 @@ namespace SOLVETOR.DockFloatNet
                         {
                             oldRC.X -= cx; oldRC.Width += cx;
                         }
-                        pFrame.ShrinkBlock(pTmpChild.pparent, oldRC, (byte)Window32AndCst.LEFT_MOVE);
+                        pFrame.ShrinkBlock(pTmpChild.pparent, oldRC, Window32AndCst.LEFT_MOVE);
                     }
                     break;
                 }
@@ -507,12 +507,12 @@ namespace SOLVETOR.DockFloatNet
 
             byte btAlign;
             if (pTmpChild.btalign == DockFloatControl.IDW_DOCKBAR_TOP)
-                btAlign = (byte)DockFloatControl.IDW_DOCKBAR_BOTTOM;
+                btAlign = DockFloatControl.IDW_DOCKBAR_BOTTOM;
             else if (pTmpChild.btalign == DockFloatControl.IDW_DOCKBAR_BOTTOM)
-                btAlign = (byte)DockFloatControl.IDW_DOCKBAR_TOP;
+                btAlign = DockFloatControl.IDW_DOCKBAR_TOP;
             else if (pTmpChild.btalign == DockFloatControl.IDW_DOCKBAR_LEFT)
-                btAlign = (byte)DockFloatControl.IDW_DOCKBAR_RIGHT;
-            else btAlign = (byte)DockFloatControl.IDW_DOCKBAR_LEFT;
+                btAlign = DockFloatControl.IDW_DOCKBAR_RIGHT;
+            else btAlign = DockFloatControl.IDW_DOCKBAR_LEFT;
             // check if there is any noempty in the parent accommodates.
             if ((pTmpParent.pfchild != null) && pTmpParent.pfchild != pTmpChild)
             {
@@ -534,8 +534,8 @@ namespace SOLVETOR.DockFloatNet
                     byte btSty;
                     if (pTmpParent.btstyle == DockFloatControl.IDW_DOCKBAR_TOP ||
                                  pTmpParent.btstyle == DockFloatControl.IDW_DOCKBAR_BOTTOM)
-                        btSty = (byte)DockFloatControl.IDW_DOCKBAR_TOP;
-                    else btSty = (byte)DockFloatControl.IDW_DOCKBAR_LEFT;
+                        btSty = DockFloatControl.IDW_DOCKBAR_TOP;
+                    else btSty = DockFloatControl.IDW_DOCKBAR_LEFT;
                     Rectangle rc = new Rectangle(0, 0, 0, 0);
                     pOther.GetBlockRect(pFrame, ref rc);
                     // either has empty parent to accommodate, so we place this in the slider window.

@@ -764,10 +764,10 @@ namespace SOLVETOR.DockFloatNet
 						iTotal = m_rc.Height;
 					// The result is truncated to short. The slack on a section has to lie between
 					// -32768 and 32767 for the sign to survive.
-					short iChange = (short)(iTotal - (int)iSec);
+					short iChange = (short)(iTotal - iSec);
 					int iNeedHW = 0;
 					PrepareExpandOrShrink(pbarlist,0,0,pbarlist.GetCount(),pOrderList,
-						(short)(iChange),btopbottom,iTotal,0,ref iNeedHW);
+						iChange,btopbottom,iTotal,0,ref iNeedHW);
 					iNeedHW = CompareSecWH(btopbottom,iNeedHW);
 					if(iNeedHW != 0)
 					{
