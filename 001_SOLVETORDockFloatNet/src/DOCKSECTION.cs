@@ -551,10 +551,10 @@ namespace SOLVETOR.DockFloatNet
                     pTmpParent.pminsliderwnd.Bounds = rc1;
                     pTmpParent.pminsliderwnd.BringToFront();
 
-                    // The shrink runs once with move 0 and once with move 1, over the same
+                    // The shrink runs once with LEFT_MOVE and once with TOP_MOVE, over the same
                     // rectangle.
-                    pFrame.ShrinkBlock(pOther.pparent, rc, 0);
-                    pFrame.ShrinkBlock(pOther.pparent, rc, 1);
+                    pFrame.ShrinkBlock(pOther.pparent, rc, Window32AndCst.LEFT_MOVE);
+                    pFrame.ShrinkBlock(pOther.pparent, rc, Window32AndCst.TOP_MOVE);
                     return;
                 }
                 else
@@ -701,10 +701,10 @@ namespace SOLVETOR.DockFloatNet
                     if (ppInfo[i].m_pBar.m_pCurDockFrame == pFrame)
                         dwMisc1 |= (uint)Window32AndCst.FDCURRENTMASK;
 
-                    if (ppInfo[i].m_pBar.m_iPinStyle == 2)
+                    if (ppInfo[i].m_pBar.m_iPinStyle == Window32AndCst.NOFIXEDPIN)
                         dwMisc1 |= (uint)Window32AndCst.FDNOFIXEDPINMASK;
 
-                    if (ppInfo[i].m_pBar.m_iPinStyle != 0)
+                    if (ppInfo[i].m_pBar.m_iPinStyle != Window32AndCst.NOPIN)
                         dwMisc1 |= (uint)Window32AndCst.HAVEPINMASK;
 
                     if (ppInfo[i].m_pBar.HasDragArea)
