@@ -232,8 +232,7 @@ namespace SOLVETOR.DockFloatNet
             // ptMove.
             Rectangle rc = new Rectangle(m_rc.X, m_rc.Y, m_rc.Width, m_rc.Height);
             rc = pFrame.m_UserControl.RectangleToScreen(rc);
-            byte btAlign = InnerSection(ref rc, ptMove, ref iSecFlag);
-            return btAlign;
+            return InnerSection(ref rc, ptMove, ref iSecFlag);
         }
         public bool CheckIfAllEmpty()
         {
@@ -258,9 +257,7 @@ namespace SOLVETOR.DockFloatNet
             m_pSliderWnd = new CSliderWnd();
             m_pSliderWnd.m_btDockStyle = btDockStyle;
             ((CSliderWnd)m_pSliderWnd).m_pDockFrame = pFrame;
-            Rectangle rect = new Rectangle(0, 0, 0, 0);
-
-            m_pSliderWnd.Bounds = rect;
+            m_pSliderWnd.Bounds = new Rectangle(0, 0, 0, 0);
 
             m_pSliderWnd.Parent = pFrame.m_UserControl;
             m_pSliderWnd.BringToFront();
@@ -571,8 +568,7 @@ namespace SOLVETOR.DockFloatNet
         public virtual void AddFDToBlock(CBaseFrame pFrame, DockFloatControl pFloatDockBar)
         {
             // The bar's current block is the one that gets adopted.
-            CDockBlock pBlock = pFloatDockBar.m_pCurBlock;
-            AddFDToBlock(pFrame, pBlock);
+            AddFDToBlock(pFrame, pFloatDockBar.m_pCurBlock);
         }
 
         public virtual void GetRemoveRect(DockFloatControl pBar, ref Rectangle pRC)
@@ -583,13 +579,11 @@ namespace SOLVETOR.DockFloatNet
         public bool CheckValidBlock(CDockBlock pBlock)
         {
             if (pBlock == null) return false;
-            string str;
             if (pBlock.pfloatdockbar != null)
             {
-                str = pBlock.pfloatdockbar.GetVirtualToken();
                 // A bar with an empty virtual token makes the block invalid, even though a bar is
                 // present.
-                if (str.Length < 1) return (false);
+                if (pBlock.pfloatdockbar.GetVirtualToken().Length < 1) return (false);
             }
 
             // Any block holding a bar is valid, as is one whose left edge is not the -6000 marker.
@@ -670,10 +664,8 @@ namespace SOLVETOR.DockFloatNet
 
             for (int i = 0; i < nNum; i++)
             {
-                string ret;
                 // Keys run TAB0, TAB1 and so on, in list order.
-                ret = "TAB" + i;
-                childKey_Section = pRegKey.CreateChild(ret);
+                childKey_Section = pRegKey.CreateChild("TAB" + i);
                 // This starting value is kept as is for entries that carry a stored token. Bar
                 // entries add or clear flag bits on top of it.
                 string sz; uint dwMisc1 = 0XFF8E0F80;
@@ -694,8 +686,7 @@ namespace SOLVETOR.DockFloatNet
                     if (ppInfo[i].m_pBar.m_iPinStyle == Window32AndCst.NOFIXEDPIN)
                         dwMisc1 |= (uint)Window32AndCst.FDNOFIXEDPINMASK;
 
-                    bool bVisible = ppInfo[i].m_pBar.Visible;
-                    if (bVisible == true)
+                    if (ppInfo[i].m_pBar.Visible == true)
                         dwMisc1 |= (uint)Window32AndCst.FDVISIBLEMASK;
 
                     if (ppInfo[i].m_pBar.m_pCurDockFrame == pFrame)
@@ -865,9 +856,7 @@ namespace SOLVETOR.DockFloatNet
             // A section with no valid block is skipped, and the returned number stays the same.
             if (!CheckValidBlock(m_pDockState)) return iSecNo;
 
-            string sz;
-            sz = "SEC" + iSecNo;
-            DFStatesIO childKey_Section = psecskey.CreateChild(sz);
+            DFStatesIO childKey_Section = psecskey.CreateChild("SEC" + iSecNo);
             childKey_Section.Save(psecskey, "WIDTH", m_rc.Width);
             childKey_Section.Save(psecskey, "HEIGHT", m_rc.Height);
 
@@ -902,10 +891,7 @@ namespace SOLVETOR.DockFloatNet
             SaveExtraSecInfo(childKey_Section);
 
             #region To save the block
-            sz = "ROOTBLOCK";
-            CDockBlock pBlock = m_pDockState;
-            DFStatesIO childKey_Block = childKey_Section.CreateChild(sz);
-            SaveBlocks(pFrame, childKey_Block, pBlock);
+            SaveBlocks(pFrame, childKey_Section.CreateChild("ROOTBLOCK"), m_pDockState);
             #endregion To save the block
             // Each saved section consumes exactly one SEC number.
             iSecNo++;

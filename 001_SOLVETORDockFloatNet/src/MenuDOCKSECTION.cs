@@ -30,10 +30,9 @@ namespace SOLVETOR.DockFloatNet
 				if(info.pbar.m_btCurDockStyle == DockFloatControl.IDW_DOCKBAR_TOP ||
 					info.pbar.m_btCurDockStyle == DockFloatControl.IDW_DOCKBAR_BOTTOM)
 				{
-					int i;
 					rect.Width = m_rc.Width;
-					rect.X = i = 0;
-					rect.Y = i;
+					rect.X = 0;
+					rect.Y = 0;
 				}
 				else
 				{

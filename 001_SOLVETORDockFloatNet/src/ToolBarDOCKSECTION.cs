@@ -162,7 +162,6 @@ namespace SOLVETOR.DockFloatNet
 			dwMisc <<= 8;
 			// Kept apart, as dwMisc is reused for each block's flags below.
 			int dwSecMisc = dwMisc;
-			string szTmp;
 			int iIndex = 0;
 			CDockBlock pCurBlock = m_pDockState;
 			while(pCurBlock != null)
@@ -178,8 +177,7 @@ namespace SOLVETOR.DockFloatNet
 							break;
 						}
 					}
-					szTmp = "BLOCK" + iIndex;
-					pBlockKey = pRegKey.CreateChild(szTmp);
+					pBlockKey = pRegKey.CreateChild("BLOCK" + iIndex);
 					dwMisc = 0;
 					dwMisc |= pCurBlock.btstyle;
 					dwMisc <<= 8;
@@ -195,8 +193,7 @@ namespace SOLVETOR.DockFloatNet
 					// position that is not the -6000 marker.
 					if(pChildBlock.pfloatdockbar != null || pChildBlock.prc.Left != -6000 && pChildBlock.prc.Top != -6000 && pChildBlock.pfloatdockbar == null)
 					{
-						szTmp = "BLOCK" + iIndex;
-						pBlockKey = pRegKey.CreateChild(szTmp);
+						pBlockKey = pRegKey.CreateChild("BLOCK" + iIndex);
 						dwMisc = 0;
 						dwMisc |= pCurBlock.btstyle;
 						dwMisc <<= 8;
@@ -1253,8 +1250,7 @@ namespace SOLVETOR.DockFloatNet
 						return;
 				}
 			}
-			CDockBlock pBlock = pBar.m_pCurBlock;
-			DetachBlock(pBlock);
+			DetachBlock(pBar.m_pCurBlock);
 			int iPosSec;
 			iPosSec = 0;
 			CDockBlock pBefore = GetDockBeforeAfter(pt,ref iPosSec);
@@ -1486,8 +1482,7 @@ namespace SOLVETOR.DockFloatNet
 			if(pBar.m_bGeneric == false)
 			{
 				Rectangle rc = m_rc;
-				Control parent = m_hWnd.Parent;
-				rc = parent.RectangleToScreen(rc);
+				rc = m_hWnd.Parent.RectangleToScreen(rc);
 				bool bLD = false;
 				int iTotalH = rc.Height;
 				int iTotalW = rc.Width;
