@@ -124,11 +124,11 @@ namespace SOLVETOR.DockFloatNet
 
                 // The slider gets the same signed offset as the rectangle. With iMove 10 on a
                 // right section, m_rc.X drops by 10 and MoveTo gets -10.
-                int iMove1 = iMove;
+                int iSliderMove = iMove;
                 if (btDockStyle == DockFloatControl.IDW_DOCKBAR_RIGHT ||
                         btDockStyle == DockFloatControl.IDW_DOCKBAR_BOTTOM)
-                    iMove1 = -iMove;
-                m_pSliderWnd.MoveTo(iMove1);
+                    iSliderMove = -iMove;
+                m_pSliderWnd.MoveTo(iSliderMove);
             }
         }
 
@@ -614,14 +614,14 @@ namespace SOLVETOR.DockFloatNet
                 else return (false);
             }
             // Otherwise the block is valid if either subtree is. The first child is checked first.
-            Boolean b1 = false;
+            Boolean bValid = false;
             if (pBlock.pfchild != null)
-                b1 = CheckValidBlock(pBlock.pfchild);
-            if (b1 == true)
-                return b1;
+                bValid = CheckValidBlock(pBlock.pfchild);
+            if (bValid == true)
+                return bValid;
             if (pBlock.pschild != null)
-                b1 = CheckValidBlock(pBlock.pschild);
-            return b1;
+                bValid = CheckValidBlock(pBlock.pschild);
+            return bValid;
 
         }
 
@@ -648,10 +648,10 @@ namespace SOLVETOR.DockFloatNet
             {
                 nNum = (pBlock.m_pPersistInfoList.GetCount());
                 ppInfo = new CPersistInfo[nNum];
-                int static_i;
-                for (static_i = 0; static_i < nNum; static_i++)
+                int i;
+                for (i = 0; i < nNum; i++)
                 {
-                    ppInfo[static_i] = (CPersistInfo)pBlock.m_pPersistInfoList.m_ppPtr[static_i];
+                    ppInfo[i] = (CPersistInfo)pBlock.m_pPersistInfoList.m_ppPtr[i];
                 }
             }
             else
@@ -746,13 +746,13 @@ namespace SOLVETOR.DockFloatNet
                     if (ppInfo[i].m_pBar != null)
                     {
                         Point prePt = ppInfo[i].m_pBar.m_ptPreFloating;
-                        Size sz1 = ppInfo[i].m_pBar.m_sizePreFloating;
+                        Size preSize = ppInfo[i].m_pBar.m_sizePreFloating;
 
                         childKey_Section.Save(pRegKey, "LEFT", prePt.X);
                         childKey_Section.Save(pRegKey, "TOP", prePt.Y);
                         // Here RIGHT and BOTTOM are far edges: origin plus size.
-                        childKey_Section.Save(pRegKey, "RIGHT", prePt.X + sz1.Width);
-                        childKey_Section.Save(pRegKey, "BOTTOM", prePt.Y + sz1.Height);
+                        childKey_Section.Save(pRegKey, "RIGHT", prePt.X + preSize.Width);
+                        childKey_Section.Save(pRegKey, "BOTTOM", prePt.Y + preSize.Height);
                         int left_Form, top_Form, width_Form, height_Form;
                         if (ppInfo[i].m_pBar.m_Form != null)
                         {
