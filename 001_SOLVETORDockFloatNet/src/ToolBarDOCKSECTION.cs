@@ -633,7 +633,7 @@ namespace SOLVETOR.DockFloatNet
 			DockFloatToolMenuBar.m_iOrderIndex++;
 			int iTotalCount = pbarlist.GetCount();
 			bool bexp = false;
-			int iTotalHW = 0, iIndex = 0,iMove = 0,imoveHW = 0;
+			int iTotalHW = 0, iIndex = 0,iMaxLen = 0,imoveHW = 0;
 			bool btopbottom;
 			if(m_pSliderWnd.m_btDockStyle == DockFloatControl.IDW_DOCKBAR_LEFT ||
 				m_pSliderWnd.m_btDockStyle == DockFloatControl.IDW_DOCKBAR_RIGHT)
@@ -652,10 +652,10 @@ namespace SOLVETOR.DockFloatNet
 			// back at the same index.
 			CheckHasPopup(btopbottom,pbarlist,ref bexp,ref iTotalHW,ref iIndex,ref imoveHW);
 			pbarlist.AddAt(pInfo,iPos);
-			iMove = 0;
-			((DockFloatToolMenuBar)(pBar)).GetMaxLength(btopbottom,ref iMove);
-			if(bexp || (btopbottom && m_rc.Width < iTotalHW + iMove) ||
-				(!btopbottom && m_rc.Height < iTotalHW + iMove))
+			iMaxLen = 0;
+			((DockFloatToolMenuBar)(pBar)).GetMaxLength(btopbottom,ref iMaxLen);
+			if(bexp || (btopbottom && m_rc.Width < iTotalHW + iMaxLen) ||
+				(!btopbottom && m_rc.Height < iTotalHW + iMaxLen))
 			{
 				int iTotalMin = GetMinTotal(pbarlist,0,pbarlist.GetCount());
 				
@@ -813,7 +813,7 @@ namespace SOLVETOR.DockFloatNet
 					ptMove = m_hWnd.PointToClient(ptMove);
 				}
 				int iTmp;
-				int iWidthOrHeight,iSecOrIndex;
+				int iHeight,iWidth;
 				if(btopbottom)
 				{
 					if(ptMove.X < iFirstPos)
@@ -824,8 +824,8 @@ namespace SOLVETOR.DockFloatNet
 					iFirstPos = ptMove.X + pInfo.size.Width;
 					ptMove.Y = 0;
 					iTotalTmp -= pInfo.size.Width;
-					iSecOrIndex = pInfo.size.Width;
-					iWidthOrHeight = m_rc.Height;
+					iWidth = pInfo.size.Width;
+					iHeight = m_rc.Height;
 
 				}
 				else
@@ -838,14 +838,14 @@ namespace SOLVETOR.DockFloatNet
 						ptMove.Y = ptMove.Y + iTmp;
 					iFirstPos = ptMove.Y + pInfo.size.Height;
 					iTotalTmp -= pInfo.size.Height;
-					iWidthOrHeight = pInfo.size.Height;
-					iSecOrIndex = m_rc.Width;
+					iHeight = pInfo.size.Height;
+					iWidth = m_rc.Width;
 
 				}
 				pInfo.pbar.Left = ptMove.X;
 				pInfo.pbar.Top = ptMove.Y;
-				pInfo.pbar.Width = iSecOrIndex;
-				pInfo.pbar.Height = iWidthOrHeight;
+				pInfo.pbar.Width = iWidth;
+				pInfo.pbar.Height = iHeight;
 			}
 		}
 
@@ -1135,7 +1135,7 @@ namespace SOLVETOR.DockFloatNet
 			GetOrderList(pbeforeList,0,pBeforeOrderList);
 			GetOrderList(pafterList,0,pAfterOrderList);
 
-			int iIndex,iSecIndex,iPos;
+			int iSlackBefore,iSlackAfter,iPos;
 			if(bTopBottom )
 			{
 				if(iMinBefore + iSpaceAfter < m_rc.Width)
@@ -1146,8 +1146,8 @@ namespace SOLVETOR.DockFloatNet
 					pt.X = iMinBefore;
 				if(pt.X > iMaxBefore)
 					pt.X = iMaxBefore;
-				iIndex = pt.X - iCurBefore;
-				iSecIndex = m_rc.Width - pt.X - iCurAfter;
+				iSlackBefore = pt.X - iCurBefore;
+				iSlackAfter = m_rc.Width - pt.X - iCurAfter;
 				// If the clamped position equals the bar's current position, nothing is laid out.
 				if(pt.X == rcMove.X)
 				{
@@ -1167,8 +1167,8 @@ namespace SOLVETOR.DockFloatNet
 
 				if(pt.Y > iMaxBefore)
 					pt.Y = iMaxBefore;
-				iIndex = pt.Y - iCurBefore;
-				iSecIndex = m_rc.Height - pt.Y - iCurAfter;
+				iSlackBefore = pt.Y - iCurBefore;
+				iSlackAfter = m_rc.Height - pt.Y - iCurAfter;
 				if(pt.Y == rcMove.Y)
 				{
 					bMove = false;
@@ -1180,18 +1180,18 @@ namespace SOLVETOR.DockFloatNet
 			if(bMove)
 			{		
 				int iNeedHW = 0;
-				PrepareExpandOrShrink(pbeforeList,0, 0,pbeforeList.GetCount(),pBeforeOrderList,(short)iIndex,
+				PrepareExpandOrShrink(pbeforeList,0, 0,pbeforeList.GetCount(),pBeforeOrderList,(short)iSlackBefore,
 					bTopBottom,iPos,0,ref iNeedHW);
 				int iBefore = iNeedHW;
-				PrepareExpandOrShrink(pafterList,iPos, 0,pafterList.GetCount(),pAfterOrderList,(short)iSecIndex,
+				PrepareExpandOrShrink(pafterList,iPos, 0,pafterList.GetCount(),pAfterOrderList,(short)iSlackAfter,
 					bTopBottom,itmp,0,ref iNeedHW);
 				if(iNeedHW > iBefore)
 					iBefore = iNeedHW;
 				int iSecChange = CompareSecWH(bTopBottom,iBefore);
 				if(iSecChange != 0)
 				{
-					int iSecIndex1 = m_pSliderWnd.m_pDockFrame.GetSecIndex(m_pSliderWnd.m_btDockStyle,this);
-					m_pSliderWnd.m_pDockFrame.ReAdjustSec(this,iSecIndex1,m_pSliderWnd.m_btDockStyle,iSecChange);
+					int iSecIndex = m_pSliderWnd.m_pDockFrame.GetSecIndex(m_pSliderWnd.m_btDockStyle,this);
+					m_pSliderWnd.m_pDockFrame.ReAdjustSec(this,iSecIndex,m_pSliderWnd.m_btDockStyle,iSecChange);
 				}
 
 				for(itmp = 0;itmp < barList.GetCount();itmp++)
@@ -1483,7 +1483,7 @@ namespace SOLVETOR.DockFloatNet
 			{
 				Rectangle rc = m_rc;
 				rc = m_hWnd.Parent.RectangleToScreen(rc);
-				bool bLD = false;
+				bool bInMiddle = false;
 				int iTotalH = rc.Height;
 				int iTotalW = rc.Width;
 
@@ -1492,17 +1492,17 @@ namespace SOLVETOR.DockFloatNet
 				{
                     if (ptMove.Y > (rc.Top + iTotalH / 4) && ptMove.Y < (rc.Top + 3 * iTotalH / 4) && ptMove.X > rc.Left && ptMove.X < rc.Right)
                     {
-						bLD = true;
+						bInMiddle = true;
 					}
 				}
 				else
 				{
 					if(ptMove.X > (rc.Left + iTotalW / 4) && ptMove.X < (rc.Left + 3*iTotalW / 4) && ptMove.Y > rc.Top && ptMove.Y < rc.Bottom)
 					{
-						bLD = true;
+						bInMiddle = true;
 					}
 				}
-				if( bLD == true)
+				if( bInMiddle == true)
 				{
 					ppDockWnd = null;
 					Size szModified = new Size();
@@ -1914,7 +1914,7 @@ namespace SOLVETOR.DockFloatNet
 			{
 				btopbottom = false;
 			}
-			int iMax = 0;
+			int iPos = 0;
 			Size szModified;
 			szModified = new Size();
 			int iTotal;
@@ -1928,22 +1928,22 @@ namespace SOLVETOR.DockFloatNet
 				iTotal = m_rc.Height;
 				szModified.Width = m_rc.Width;
 			}
-			int iMinTotal = 0;
+			int iMin = 0;
 			int iTotalMin = 0 ;
 			int iSubSecCount = 0;
 			int iSubHW = 0;
 
 			// There can be no more rows than bars, so iCount entries are always enough for per-row
 			// maximum depths.
-			int[] iMax1 = new int[iCount];
+			int[] iRowMax = new int[iCount];
 			int iHW = 0;
 			for (int i = 0; i < iCount; i++)
 			{
                 LocationInfo pInfo = (LocationInfo)barlist.m_ppPtr[i];
-				((DockFloatToolMenuBar)pInfo.pbar).GetMinLength(ref iMinTotal);
+				((DockFloatToolMenuBar)pInfo.pbar).GetMinLength(ref iMin);
 				// When a bar does not fit, the previous bar takes up the space left over on its
 				// row so that the row fills the whole length.
-				if (iTotalMin + iMinTotal > iTotal)
+				if (iTotalMin + iMin > iTotal)
 				{
 					if(i >= 1)
 					{
@@ -1961,12 +1961,12 @@ namespace SOLVETOR.DockFloatNet
 					iSubHW = 0;
 				}
 				iSubHW += 1;
-				pInfo.iadjust = iMinTotal;
+				pInfo.iadjust = iMin;
 				pInfo.isubindex = iSubSecCount;
 				((DockFloatToolMenuBar)pInfo.pbar).GetMinDockHW(btopbottom,ref iHW);
-				if(iHW > iMax1[iSubSecCount])
-					iMax1[iSubSecCount] = iHW;
-				iTotalMin += iMinTotal;
+				if(iHW > iRowMax[iSubSecCount])
+					iRowMax[iSubSecCount] = iHW;
+				iTotalMin += iMin;
 			}
 			// Turns the last row index into a row count, so the count is always at least 1.
 			iSubSecCount++;
@@ -1978,8 +1978,8 @@ namespace SOLVETOR.DockFloatNet
 			// depth is filled in from ineedwh after PrepareExpandOrShrink.
 			for(int i = 0;i< iSubSecCount - 1;i++)
 			{
-				m_iSubSecHW[i] = iMax1[i];
-				iSubHW += iMax1[i];
+				m_iSubSecHW[i] = iRowMax[i];
+				iSubHW += iRowMax[i];
 			}
 			int iResultL = 0;
 			int iResultT = 0;
@@ -1992,7 +1992,7 @@ namespace SOLVETOR.DockFloatNet
 				{
 					for(int j = 0;j < iSubSecCount - 1;j++)
 					{
-						iMax = 0;
+						iPos = 0;
 						if(btopbottom)
 							szModified.Height = m_iSubSecHW[j];
 						else
@@ -2010,13 +2010,13 @@ namespace SOLVETOR.DockFloatNet
 								szModified.Width = pItemInfo.iadjust;
 							else
 								szModified.Height = pItemInfo.iadjust;
-                            ((CDFToolMenuInternal)(pBar.m_DFInternal)).RefreshPopupButtons(iResultL, iMax,
-                                ref szModified, iTotal, iTotal - iMax - pItemInfo.iadjust);
+                            ((CDFToolMenuInternal)(pBar.m_DFInternal)).RefreshPopupButtons(iResultL, iPos,
+                                ref szModified, iTotal, iTotal - iPos - pItemInfo.iadjust);
 							// The next bar in the row starts where this one ends.
 							if(btopbottom)
-								iMax += szModified.Width;
+								iPos += szModified.Width;
 							else
-								iMax += szModified.Height;
+								iPos += szModified.Height;
 						}
 						iResultL += m_iSubSecHW[j];
 						iResultT = i;
