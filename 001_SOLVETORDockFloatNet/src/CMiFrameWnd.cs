@@ -151,7 +151,7 @@ namespace SOLVETOR.DockFloatNet
                 while (pBlock != null)
                 {
                     pBlock.pfloatdockbar.OnDblClick();
-                    pBlock = (CDockBlock)pTemp.FindFirstVisible();
+                    pBlock = pTemp.FindFirstVisible();
                 }
             }
             else
@@ -225,7 +225,7 @@ namespace SOLVETOR.DockFloatNet
                 rcLeft.Width = iFrameWidth - (m_iForeignWndHW[0] + m_iForeignWndHW[2]);
                 rcLeft.Height = iFrameHeight - (m_iForeignWndHW[1] + m_iForeignWndHW[3]);
                 pSection.m_rc = rcLeft;
-                this.ShrinkBlock(pSection.m_pDockState, rcLeft, (byte)Window32AndCst.RIGHT_MOVE);
+                this.ShrinkBlock(pSection.m_pDockState, rcLeft, Window32AndCst.RIGHT_MOVE);
                 ShrinkSecs(DockFloatControl.IDW_DOCKBAR_LEFT, -32767, Int16.MaxValue);
             }
         }
@@ -538,7 +538,7 @@ namespace SOLVETOR.DockFloatNet
             m_UserControl.Text = "";
             Rectangle rc = new Rectangle();
             GetWindowRect(m_UserControl, ref rc);
-            ((CMiFrameWnd)this).m_UserControl.Bounds = rc;
+            this.m_UserControl.Bounds = rc;
             m_pMiniDragLabel = new MiniDragLabel();
 
             //set parent
