@@ -259,7 +259,7 @@ namespace SOLVETOR.DockFloatNet
 					baseFrame.m_LeftOverControl=value;
 					if(baseFrame.m_UserControl!=null)
 					{
-						value.Parent=(Control)baseFrame.m_UserControl;
+						value.Parent=baseFrame.m_UserControl;
 						baseFrame.AdjustLeftOver();
 					}
 				}
@@ -439,7 +439,7 @@ namespace SOLVETOR.DockFloatNet
 
             for (int i = 0; i < cnt; i++)
             {
-                if (Wnds.m_ppPtr[i] != (object)floatWnd)
+                if (Wnds.m_ppPtr[i] != floatWnd)
                     ((DockFloatControl)Wnds.m_ppPtr[i]).ProcessDbClick();
                 else
                     ((DockFloatControl)Wnds.m_ppPtr[i]).OnDblClick();
@@ -692,7 +692,7 @@ namespace SOLVETOR.DockFloatNet
 			if(floatWnd.m_pCurDockFrame!=null && !floatWnd.m_pCurDockFrame.m_bDockMany 
 				                && floatWnd.m_pCurDockFrame.m_UserControl!=null)
 			{
-				Window32AndCst.SetWindowPos(((IntPtr)((Control)floatWnd.m_pCurDockFrame.m_UserControl).Handle).ToInt32(),
+				Window32AndCst.SetWindowPos(floatWnd.m_pCurDockFrame.m_UserControl.Handle.ToInt32(),
 					Window32AndCst.HWND_TOP,0,0,0,0,Window32AndCst.SWP_NOMOVE|Window32AndCst.SWP_NOSIZE|Window32AndCst.SWP_NOACTIVATE);
 			}
 
