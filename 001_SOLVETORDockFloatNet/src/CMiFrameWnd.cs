@@ -287,7 +287,6 @@ namespace SOLVETOR.DockFloatNet
             {
                 return;
             }
-            DockFloatToolMenuBar pBar = (DockFloatToolMenuBar)m_pFloatDockBar;
             m_iPreExtensionX = size.Width;
 
             //include borders
@@ -418,8 +417,6 @@ namespace SOLVETOR.DockFloatNet
             pBar.m_bRun = true;
             pBar.SetParent(this.m_UserControl);
 
-            bool bBarVisible = pBar.Visible;
-
             pBar.HideOrShow(true);
 
             pBar.m_pCurDockFrame = this;
@@ -482,9 +479,7 @@ namespace SOLVETOR.DockFloatNet
             ActivateDragLabel(true);
             //set focus on child control
             Form parentForm = (Form)m_UserControl;
-            Control activeControl = parentForm.ActiveControl;
-
-            Control childControl = activeControl;
+            Control childControl = parentForm.ActiveControl;
 
             while (childControl != null)
             {
