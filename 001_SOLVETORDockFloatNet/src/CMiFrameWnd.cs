@@ -500,7 +500,7 @@ namespace SOLVETOR.DockFloatNet
         {
             if(m_pMiniDragLabel != null)
             {
-                if(bActive && m_pMiniDragLabel.m_iActive  == 1)
+                if(bActive && m_pMiniDragLabel.m_iActive  == DockFloatControl.ACTIVE)
                 {
                     return;
                 }
@@ -510,7 +510,7 @@ namespace SOLVETOR.DockFloatNet
                 }
                 if (bActive)
                 {
-                    m_pMiniDragLabel.m_iActive = 1;
+                    m_pMiniDragLabel.m_iActive = DockFloatControl.ACTIVE;
                 }
                 else
                 {
@@ -892,7 +892,7 @@ namespace SOLVETOR.DockFloatNet
             pContext.m_pBar.m_pCurBlock = pBlock;
             pRoot.InsertBlock(pBlock, pContext.m_btDockStyle, bInsertBefore, pDockSize);
 
-            pContext.m_pBar.m_btCurDockStyle = 0;
+            pContext.m_pBar.m_btCurDockStyle = DockFloatControl.IDW_DOCKBAR_LEFT;
         }
 
         public void CheckDelete()
