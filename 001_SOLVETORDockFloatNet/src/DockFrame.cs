@@ -549,7 +549,7 @@ namespace SOLVETOR.DockFloatNet
 			if(floatWnd!=null)
 			{
 				bool htmp=true;
-				if(floatWnd.m_iPinStyle==0)
+				if(floatWnd.m_iPinStyle==Window32AndCst.NOPIN)
 					htmp=false;
 
 				bool single=SingleInMini();
