@@ -1238,7 +1238,7 @@ namespace SOLVETOR.DockFloatNet
 					return;
 				CBaseFrame pFloatFrame = m_pPreDockFrame;
 				CDockBlock pFloatBlock = m_pPreBlock;
-				if(pFloatFrame is CMiFrameWnd && m_bGeneric && IsFloatFrame(pFloatFrame) && GetPreDockStyle() == 0)
+				if(pFloatFrame is CMiFrameWnd && m_bGeneric && IsFloatFrame(pFloatFrame) && GetPreDockStyle() == IDW_DOCKBAR_LEFT)
 				{
 					m_pPreBlock = null;
 					Leave(null);
