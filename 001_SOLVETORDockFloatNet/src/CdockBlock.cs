@@ -118,7 +118,7 @@ namespace SOLVETOR.DockFloatNet {
         public void RefreshNewLink(CBaseFrame pFrame, byte btDockStyle) {
             if(pminsliderwnd != null) {
                 ((CSliderWnd)pminsliderwnd).m_pDockFrame = pFrame;
-                pminsliderwnd.Parent = (Control)pFrame.GetComponent();
+                pminsliderwnd.Parent = pFrame.GetComponent();
                 pminsliderwnd.Visible = true;
                 pminsliderwnd.BringToFront();
             }
@@ -197,7 +197,7 @@ namespace SOLVETOR.DockFloatNet {
                         pminsliderwnd.Visible = false;
                         // A slider taken over by the copy is hidden and parked on the base frame's
                         // user control until it is relinked.
-                        pminsliderwnd.Parent = (Control)DockFrame.baseFrame.m_UserControl;
+                        pminsliderwnd.Parent = DockFrame.baseFrame.m_UserControl;
                     }
                 }
                 if(pBlock.pfchild != null && pBlock.pfchild.bempty == false) {
@@ -284,11 +284,11 @@ namespace SOLVETOR.DockFloatNet {
                 // A left or right dock makes a horizontal split, and anything else makes a
                 // vertical split. The first child always takes the left or top alignment.
                 if(btStyle == DockFloatControl.IDW_DOCKBAR_LEFT || btStyle == DockFloatControl.IDW_DOCKBAR_RIGHT) {
-                    this.pfchild.btalign = (byte)DockFloatControl.IDW_DOCKBAR_LEFT;
-                    this.pschild.btalign = (byte)DockFloatControl.IDW_DOCKBAR_RIGHT;
+                    this.pfchild.btalign = DockFloatControl.IDW_DOCKBAR_LEFT;
+                    this.pschild.btalign = DockFloatControl.IDW_DOCKBAR_RIGHT;
                 }else{
-                    this.pfchild.btalign = (byte)DockFloatControl.IDW_DOCKBAR_TOP;
-                    this.pschild.btalign=(byte)DockFloatControl.IDW_DOCKBAR_BOTTOM;
+                    this.pfchild.btalign = DockFloatControl.IDW_DOCKBAR_TOP;
+                    this.pschild.btalign=DockFloatControl.IDW_DOCKBAR_BOTTOM;
                 }
                 this.bempty = false;
                 // The inserted block starts out hidden. The caller is expected to show it once a
@@ -409,7 +409,7 @@ namespace SOLVETOR.DockFloatNet {
                 Rectangle rc = new Rectangle(0, 0, 0, 0);
                 CBaseFrame.SetRectEmpty(ref rc);
                 pdragtab.Dock = DockStyle.Bottom;
-                pdragtab.Parent = (Control)pActive;
+                pdragtab.Parent = pActive;
             }
             // pActive is taken out of both lists first so that the loop below re-adds it at its
             // array position.
@@ -457,7 +457,7 @@ namespace SOLVETOR.DockFloatNet {
             this.m_pPersistInfoList = new CArrayPtr();
             this.pdragtab = new CDragTab();
             this.pdragtab.Dock = DockStyle.Bottom;
-            this.pdragtab.Parent = (Control)pActive;
+            this.pdragtab.Parent = pActive;
             pdragtab.m_pDockBlock=this;
 
             for(i=0;i<iNo;i++) {
@@ -582,7 +582,7 @@ namespace SOLVETOR.DockFloatNet {
             Rectangle rc = new Rectangle(0, 0, 0, 0);
             CBaseFrame.GetWindowRect(pfloatdockbar, ref rc);
             CBaseFrame pFrame = this.pfloatdockbar.m_pCurDockFrame;
-            rc = ((Control)pFrame.m_UserControl).RectangleToClient(rc);
+            rc = pFrame.m_UserControl.RectangleToClient(rc);
             pBar.m_bRun = true;
             pBar.SetParent(pFrame.m_UserControl);
             DockFloatControl pOldBar = pfloatdockbar;
@@ -852,7 +852,7 @@ namespace SOLVETOR.DockFloatNet {
             } else if(bempty==false){
             CBaseFrame.GetWindowRect(pfloatdockbar, ref rcBlock);
             if(pFrame != null) {
-                rcBlock = ((Control)pFrame.GetComponent()).RectangleToClient(rcBlock);
+                rcBlock = pFrame.GetComponent().RectangleToClient(rcBlock);
             }
             }
         }//end
