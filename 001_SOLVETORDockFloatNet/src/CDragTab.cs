@@ -251,7 +251,7 @@ namespace SOLVETOR.DockFloatNet
             // RelayoutTabs sets each tab's m_iBegin and m_iEnd; the tooltip loop below depends on
             // those values, so it must run first.
             CBaseFrame.RelayoutTabs(this.m_Tabs, this, CBaseFrame.m_MiniFont, 
-                (byte)DockFloatControl.IDW_DOCKBAR_TOP, 0);
+                DockFloatControl.IDW_DOCKBAR_TOP, 0);
             int i, iCount = this.m_Tabs.GetCount();
             Rectangle rcCur = ClientRectangle;
             for (i = 0; i < iCount; i++)
