@@ -143,22 +143,22 @@ namespace SOLVETOR.DockFloatNet
                 }
                 this.Left = iBegin;
                 this.Top = iOffset;
-                m_CustButton.Width = (int)m_iCustomButtonHW;
+                m_CustButton.Width = m_iCustomButtonHW;
 
                 // i < 0 here only when no button fit; the bar then collapses to m_iMinHW in
                 // height.
                 if (i < 0)
                 {
-                    pFreeSize.Height = (int)m_iMinHW;
-                    this.Width = (int)pFreeSize.Width;
-                    this.Height = (int)pFreeSize.Height;
+                    pFreeSize.Height = m_iMinHW;
+                    this.Width = pFreeSize.Width;
+                    this.Height = pFreeSize.Height;
                 }
                 else
                 {
-                    pFreeSize.Height = (int)(m_iHY + 2 * m_iPadHW);
-                    this.Width = (int)pFreeSize.Width;
-                    this.Height = (int)pFreeSize.Height;
-                    m_CustButton.Height = (int)(m_iHY + 2 * m_iPadHW);
+                    pFreeSize.Height = m_iHY + 2 * m_iPadHW;
+                    this.Width = pFreeSize.Width;
+                    this.Height = pFreeSize.Height;
+                    m_CustButton.Height = m_iHY + 2 * m_iPadHW;
                 }
             }
             else
@@ -264,8 +264,8 @@ namespace SOLVETOR.DockFloatNet
                 this.Left = iOffset;
 
                 pFreeSize.Width = m_iToolBarHW + 2 * m_iPadHW;
-                this.Width = (int)pFreeSize.Width;
-                this.Height = (int)pFreeSize.Height;
+                this.Width = pFreeSize.Width;
+                this.Height = pFreeSize.Height;
                 this.Invalidate();
 
                 m_CustButton.Height = m_iCustomButtonHW;
@@ -415,48 +415,48 @@ namespace SOLVETOR.DockFloatNet
                 {
                     this.Controls.Remove(m_DragLabel);
                     m_DragLabel.Dock = DockStyle.Top;//DOCK_TOP
-                    m_DragLabel.Height = (int)(Window32AndCst.MINI_CAPTION_HW);
+                    m_DragLabel.Height = Window32AndCst.MINI_CAPTION_HW;
                     this.Controls.Add(m_DragLabel);
                     this.Controls.Remove(m_CustButton);
                     m_CustButton.Dock = DockStyle.Bottom;
                     // The custom button is sized from m_iCustomButtonHW, so RefreshPopupButtons
                     // must already have run for this dock style.
                     m_CustButton.Size = new Size(
-                        (int)(this.Size.Width),
-                        (int)(m_iCustomButtonHW));
+                        this.Size.Width,
+                        m_iCustomButtonHW);
                     m_CustButton.Parent = this;
                 }
                 else
                 {
                     this.Controls.Remove(m_DragLabel);
                     m_DragLabel.Dock = DockStyle.Left;//DOCK_LEFT
-                    m_DragLabel.Width = (int)(Window32AndCst.MINI_CAPTION_HW);
+                    m_DragLabel.Width = Window32AndCst.MINI_CAPTION_HW;
                     this.Controls.Add(m_DragLabel);
                     this.Controls.Remove(m_CustButton);
                     m_CustButton.Dock = DockStyle.Right;
                     m_CustButton.Size = new Size(
-                        (int)(m_iCustomButtonHW),
-                        (int)(this.Size.Height));
+                        m_iCustomButtonHW,
+                        this.Size.Height);
                     m_CustButton.Parent = this;
                     if (!m_bHasPopup)
                     {
                         // Centre the panel across the bar's thickness. Use the full button height
                         // when nothing overflows, otherwise the height computed for the visible
                         // buttons.
-                        m_Panel.Top = (Height - (int)m_iHY) / 2;
-                        m_Panel.Height = (int)m_iHY;
+                        m_Panel.Top = (Height - m_iHY) / 2;
+                        m_Panel.Height = m_iHY;
                     }
                     else
                     {
-                        int d = (this.Height - (int)m_iToolBarHW) / 2;
+                        int d = (this.Height - m_iToolBarHW) / 2;
                         m_Panel.Top = d;
-                        m_Panel.Height = (int)m_iToolBarHW;
+                        m_Panel.Height = m_iToolBarHW;
                     }
 
-                    m_Panel.Width = this.Width - (int)DragLabel.m_iDragHW
-                        - (int)m_iCustomButtonHW
-                        - 2 * (int)(DockFloatToolMenuBar.m_iXBorder)
-                        - 2 * (int)(m_iPadHW);
+                    m_Panel.Width = this.Width - DragLabel.m_iDragHW
+                        - m_iCustomButtonHW
+                        - 2 * DockFloatToolMenuBar.m_iXBorder
+                        - 2 * m_iPadHW;
                 }
             }
             else
@@ -473,7 +473,7 @@ namespace SOLVETOR.DockFloatNet
                 m_DragLabel.Dock = DockStyle.Top;
                 this.Controls.Add(m_DragLabel);
                 Rectangle rc = this.ClientRectangle;
-                rc.Y += (int)DragLabel.m_iDragHW;
+                rc.Y += DragLabel.m_iDragHW;
                 m_Panel.Bounds = rc;
             }
         }
@@ -508,8 +508,8 @@ namespace SOLVETOR.DockFloatNet
             // float position and the horizontal dimensions.
             if (sz.Width < 0)
             {
-                Point pt = new Point((int)m_shArInitialFloat[0],
-                    (int)m_shArInitialFloat[1]);
+                Point pt = new Point(m_shArInitialFloat[0],
+                    m_shArInitialFloat[1]);
                 m_ptPreFloating = pt;
                 // The left-dock call only refreshes the cached vertical sizes; sz is then
                 // overwritten by the top-dock call.
@@ -540,24 +540,24 @@ namespace SOLVETOR.DockFloatNet
                     }
                     if (!m_bHasPopup)
                     {
-                        m_Panel.Top = (Height - (int)m_iHY) / 2;
-                        m_Panel.Height = (int)m_iHY;
+                        m_Panel.Top = (Height - m_iHY) / 2;
+                        m_Panel.Height = m_iHY;
                     }
                     else
                     {
-                        int d = (this.Height - (int)m_iToolBarHW) / 2;
+                        int d = (this.Height - m_iToolBarHW) / 2;
                         m_Panel.Top = d;
-                        m_Panel.Height = (int)m_iToolBarHW;
+                        m_Panel.Height = m_iToolBarHW;
                     }
 
-                    m_Panel.Width = this.Width - (int)(DragLabel.m_iDragHW)
-                        - (int)(m_iCustomButtonHW)
-                        - 2 * (int)(DockFloatToolMenuBar.m_iXBorder)
-                        - 2 * (int)(m_iPadHW);
+                    m_Panel.Width = this.Width - DragLabel.m_iDragHW
+                        - m_iCustomButtonHW
+                        - 2 * DockFloatToolMenuBar.m_iXBorder
+                        - 2 * m_iPadHW;
                 }
                 else
                 {
-                    m_Panel.Top = (int)(DragLabel.m_iDragHW) + (int)(m_iPadHW);
+                    m_Panel.Top = DragLabel.m_iDragHW + m_iPadHW;
                     if (!m_bHasPopup)
                         m_iToolBarHW = m_iVX;
                     // A thickness of 0 means no button fit vertically; the panel then spans the
@@ -569,12 +569,12 @@ namespace SOLVETOR.DockFloatNet
                     }
                     else
                     {
-                        m_Panel.Left = (Width - (int)m_iToolBarHW) / 2;
-                        m_Panel.Width = (int)(m_iToolBarHW);
+                        m_Panel.Left = (Width - m_iToolBarHW) / 2;
+                        m_Panel.Width = m_iToolBarHW;
                     }
-                    m_Panel.Height = Height - (int)(DragLabel.m_iDragHW)
-                        - (int)(m_iCustomButtonHW)
-                        - 2 * (int)(m_iPadHW);
+                    m_Panel.Height = Height - DragLabel.m_iDragHW
+                        - m_iCustomButtonHW
+                        - 2 * m_iPadHW;
                 }
                 m_CustButton.Invalidate();
             }
@@ -588,8 +588,8 @@ namespace SOLVETOR.DockFloatNet
                     // When floating, the panel fills the host frame minus the caption and the
                     // frame borders on both sides.
                     m_Panel.Height = Parent.Height - m_DragLabel.Height
-                        - 2 * (int)(CBaseFrame.m_sizeFrameBorder.Height);
-                    m_Panel.Width = Parent.Width - 2 * (int)(CBaseFrame.m_sizeFrameBorder.Width);
+                        - 2 * CBaseFrame.m_sizeFrameBorder.Height;
+                    m_Panel.Width = Parent.Width - 2 * CBaseFrame.m_sizeFrameBorder.Width;
                 }
             }
             base.OnResize(e);
