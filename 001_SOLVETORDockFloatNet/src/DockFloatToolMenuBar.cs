@@ -132,8 +132,8 @@ namespace SOLVETOR.DockFloatNet
         {
             DOCKSECTION pNewSection;
             pNewSection = new ToolBarDOCKSECTION();
-            ((ToolBarDOCKSECTION)(DOCKSECTION)pNewSection).addChild(this);
-            ((ToolBarDOCKSECTION)(DOCKSECTION)pNewSection).setParent(m_pCurDockFrame);
+            ((ToolBarDOCKSECTION)pNewSection).addChild(this);
+            ((ToolBarDOCKSECTION)pNewSection).setParent(m_pCurDockFrame);
             m_pSection = pNewSection;
             return (pNewSection);
         }
@@ -429,7 +429,7 @@ namespace SOLVETOR.DockFloatNet
                         m_sizeNewDock = szNewDock;
                         // Assumes the bar sits in a valid section at m_iCurSecIndex of the current
                         // dock stack, with a ToolBarDOCKSECTION there.
-                        pt = (ToolBarDOCKSECTION)(DOCKSECTION)(m_pDockSite.m_ppDockStacks[m_btCurDockStyle].
+                        pt = (ToolBarDOCKSECTION)(m_pDockSite.m_ppDockStacks[m_btCurDockStyle].
                                     m_DockSection.m_ppPtr[m_iCurSecIndex]);
 
                         m_bScreen = false;
