@@ -550,9 +550,7 @@ namespace SOLVETOR.DockFloatNet
                 
                 // Assumes at least one tab; with an empty list this index throws.
                 pText = (CTabPosText)m_Tabs.m_ppPtr[iActiveIndex];
-                int iBegin = pText.m_iBegin;
-                int iEnd = pText.m_iEnd;
-                DrawTab(hDC, iBegin, iEnd, pText.m_sText, true, 
+                DrawTab(hDC, pText.m_iBegin, pText.m_iEnd, pText.m_sText, true, 
                     pText.m_pBar.m_Icon);
 
                 //Line
