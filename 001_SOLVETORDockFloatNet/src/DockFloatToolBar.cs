@@ -448,8 +448,7 @@ namespace SOLVETOR.DockFloatNet
                     }
                     else
                     {
-                        int d = (this.Height - m_iToolBarHW) / 2;
-                        m_Panel.Top = d;
+                        m_Panel.Top = (this.Height - m_iToolBarHW) / 2;
                         m_Panel.Height = m_iToolBarHW;
                     }
 
@@ -508,9 +507,8 @@ namespace SOLVETOR.DockFloatNet
             // float position and the horizontal dimensions.
             if (sz.Width < 0)
             {
-                Point pt = new Point(m_shArInitialFloat[0],
+                m_ptPreFloating = new Point(m_shArInitialFloat[0],
                     m_shArInitialFloat[1]);
-                m_ptPreFloating = pt;
                 // The left-dock call only refreshes the cached vertical sizes; sz is then
                 // overwritten by the top-dock call.
                 GetToolBarDim(ref sz, IDW_DOCKBAR_LEFT);
@@ -545,8 +543,7 @@ namespace SOLVETOR.DockFloatNet
                     }
                     else
                     {
-                        int d = (this.Height - m_iToolBarHW) / 2;
-                        m_Panel.Top = d;
+                        m_Panel.Top = (this.Height - m_iToolBarHW) / 2;
                         m_Panel.Height = m_iToolBarHW;
                     }
 
@@ -650,8 +647,7 @@ namespace SOLVETOR.DockFloatNet
                 int SysCommand = lp.wParam.ToInt32();
                 Control c = Control.FromHandle(lp.hwnd);
                 if ((c != null) && (c is Form)) {
-                    Form mdiHost = (Form)c;
-                    if (mdiHost.IsMdiChild){
+                    if (((Form)c).IsMdiChild){
                         if (SysCommand == Window32AndCst.SC_MAXIMIZE) {
                             SysCommand = 0;
                         } else if (SysCommand == Window32AndCst.SC_MINIMIZE) {
@@ -756,8 +752,7 @@ namespace SOLVETOR.DockFloatNet
                 if (bIsNativeComboDropDown)
                     return false;
                 Point pt = new Point();
-                IntPtr p = m.LParam;
-                int iWParam = p.ToInt32();
+                int iWParam = m.LParam.ToInt32();
                 pt.X = iWParam & 0XFFFF;
                 // The coordinates are unpacked from lParam: X from the low word, Y from the
                 // shifted high word. The sign of negative coordinates is not kept.
