@@ -294,11 +294,9 @@ namespace SOLVETOR.DockFloatNet
         /// </summary>
         protected override void OnPaint(PaintEventArgs e)
         {
-            Graphics g;
             if (!(m_bFloating))
             {
-                g = e.Graphics;
-                ControlPaint.DrawBorder3D(g, ClientRectangle, Border3DStyle.RaisedInner);
+                ControlPaint.DrawBorder3D(e.Graphics, ClientRectangle, Border3DStyle.RaisedInner);
             }
             base.OnPaint(e);
         }
