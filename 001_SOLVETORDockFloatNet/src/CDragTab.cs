@@ -26,7 +26,7 @@ namespace SOLVETOR.DockFloatNet
         {
             // The huge width lets the strip span any parent; docking to the bottom then clips it
             // to the parent's real width.
-            this.Size = new Size(32000, 25); this.Dock = DockStyle.Bottom;
+            this.Size = new Size(32000, Window32AndCst.TABHEIGHT); this.Dock = DockStyle.Bottom;
             m_iTabStyle = DockFloatControl.PROPERTYPAGETAB;
             m_Tabs = new CArrayPtr();
         }
@@ -639,15 +639,15 @@ namespace SOLVETOR.DockFloatNet
                 }
                 // The icon is drawn only when 16 pixels fit after the 2-pixel margin, e.g. a tab
                 // 17 wide gives 15 and no icon.
-                if (iWidth > 16)
+                if (iWidth > Window32AndCst.ICONSIZE)
                 {
-                    iWidth = 16;
+                    iWidth = Window32AndCst.ICONSIZE;
                 }
                 iBegin2 = iBegin + 2;
                 int iTop = 2;
-                if (iWidth >= 16)
+                if (iWidth >= Window32AndCst.ICONSIZE)
                 {
-                    hDC.DrawIcon(pIcon, new Rectangle(iBegin2, iTop + 3, 16, 16));
+                    hDC.DrawIcon(pIcon, new Rectangle(iBegin2, iTop + 3, Window32AndCst.ICONSIZE, Window32AndCst.ICONSIZE));
                 }
             }
 
