@@ -316,24 +316,24 @@ namespace SOLVETOR.DockFloatNet {
         public void CalculateRatio(CDockBlock pExistBlock, CDockBlock pNewBlock, Size pNewSize) {
             Rectangle rc=new Rectangle(0,0,0,0);
             pExistBlock.GetBlockRect(null, ref rc);
-            int iTwo = rc.Bottom - rc.Top;
-            int iOne = rc.Right - rc.Left;
+            int iHeight = rc.Bottom - rc.Top;
+            int iWidth = rc.Right - rc.Left;
             if(btstyle == DockFloatControl.IDW_DOCKBAR_TOP || btstyle == DockFloatControl.IDW_DOCKBAR_BOTTOM) {
-                if(iTwo > 0 && iTwo > pNewSize.Height && pNewSize.Height > 0) {
+                if(iHeight > 0 && iHeight > pNewSize.Height && pNewSize.Height > 0) {
                     if(pNewBlock.btalign == DockFloatControl.IDW_DOCKBAR_TOP) {
-                        fratio = ((float)pNewSize.Height) / ((float)(iTwo - pNewSize.Height));
+                        fratio = ((float)pNewSize.Height) / ((float)(iHeight - pNewSize.Height));
                     } else {
-                        fratio = ((float)(iTwo - pNewSize.Height)) / ((float)pNewSize.Height);
+                        fratio = ((float)(iHeight - pNewSize.Height)) / ((float)pNewSize.Height);
                     }
                     return;
                 }
             }
             if(btstyle == DockFloatControl.IDW_DOCKBAR_LEFT || btstyle == DockFloatControl.IDW_DOCKBAR_RIGHT) {
-                if(iOne > 0 && iOne > pNewSize.Width && pNewSize.Width > 0) {
+                if(iWidth > 0 && iWidth > pNewSize.Width && pNewSize.Width > 0) {
                     if(pNewBlock.btalign == DockFloatControl.IDW_DOCKBAR_LEFT) {
-                        fratio = ((float)pNewSize.Width) / ((float)(iOne - pNewSize.Width));
+                        fratio = ((float)pNewSize.Width) / ((float)(iWidth - pNewSize.Width));
                     } else {
-                        fratio = ((float)(iOne - pNewSize.Width)) / ((float)pNewSize.Width);
+                        fratio = ((float)(iWidth - pNewSize.Width)) / ((float)pNewSize.Width);
                     }
                 }
             }
@@ -595,7 +595,7 @@ namespace SOLVETOR.DockFloatNet {
             pBar.HideOrShow(true);
             pBar.BringToFront();
             int iIndex = this.FindIndex(pBar);
-            int i = this.FindIndex(pOldBar);
+            int iOldIndex = this.FindIndex(pOldBar);
             // If there is no tab strip yet, one is built holding the old and new panels, ordered
             // by their persisted positions. The new panel is made active.
             if(pdragtab == null || pdragtab.m_Tabs.GetCount() == 0) {
@@ -605,7 +605,7 @@ namespace SOLVETOR.DockFloatNet {
                     pdragtab.Parent = pBar;
                 }
                 pdragtab.m_pDockBlock = this;
-                if(i <= iIndex) {
+                if(iOldIndex <= iIndex) {
                     pdragtab.Add(pOldBar);
                     pdragtab.Add(pBar);
                     pdragtab.m_iActive = 1;
@@ -682,15 +682,15 @@ namespace SOLVETOR.DockFloatNet {
                 return -1;
             }
             int index;
-            int j = this.m_pPersistInfoList.GetCount();
-            int k = 0;
-            for(index = 0 ; index < j ; index++) {
+            int iTabs = this.m_pPersistInfoList.GetCount();
+            int iTabPos = 0;
+            for(index = 0 ; index < iTabs ; index++) {
                 DockFloatControl pBarInTab = ((CPersistInfo)this.m_pPersistInfoList.m_ppPtr[index]).m_pBar;
                 if(pBarInTab != null) {
                     if((pBarInTab.m_pCurBlock == this) && (pBarInTab.m_pCurBlock.bempty == false)) {
                         if(pBar != pBarInTab) {
                             if(pdragtab != null && pdragtab.InTabs(pBarInTab)) {
-                                k++;
+                                iTabPos++;
                             }
                         }
                     }
@@ -698,7 +698,7 @@ namespace SOLVETOR.DockFloatNet {
                         if(pdragtab == null || pdragtab.m_Tabs.GetCount() == 0) {
                             return index;
                         }
-                        return k;
+                        return iTabPos;
                     }
                 }
             }
@@ -724,8 +724,8 @@ namespace SOLVETOR.DockFloatNet {
                 this.m_pPersistInfoList.AddTail(cp);
                 return;
             }
-            int l = this.m_pPersistInfoList.GetCount();
-            for(i = 0; i < l; i++) {
+            int iTabs = this.m_pPersistInfoList.GetCount();
+            for(i = 0; i < iTabs; i++) {
                 if(pBar == ((CPersistInfo)this.m_pPersistInfoList.m_ppPtr[i]).m_pBar) {
                     return;
                 }
