@@ -366,14 +366,14 @@ namespace SOLVETOR.DockFloatNet
         internal void GetToolBarDim(ref Size pSize, int iStyle)
         {
             InitToolBarInfo();
-            bool b;
+            bool bTopBottom;
             if ((iStyle == IDW_DOCKBAR_TOP) || (iStyle == IDW_DOCKBAR_BOTTOM))
-                b = true;
-            else b = false;
+                bTopBottom = true;
+            else bTopBottom = false;
             if (m_pToolBar != null)
             {
                 GetButtonsDim(ref pSize, iStyle);
-                if (b)
+                if (bTopBottom)
                 { // Horizontal IDW_DOCKBAR_TOP or IDW_DOCKBAR_BOTTOM
                     pSize.Width += 2 * DockFloatToolMenuBar.m_iXBorder;
                     m_iHX = pSize.Width;
@@ -752,11 +752,11 @@ namespace SOLVETOR.DockFloatNet
                 if (bIsNativeComboDropDown)
                     return false;
                 Point pt = new Point();
-                int iWParam = m.LParam.ToInt32();
-                pt.X = iWParam & 0XFFFF;
+                int iLParam = m.LParam.ToInt32();
+                pt.X = iLParam & 0XFFFF;
                 // The coordinates are unpacked from lParam: X from the low word, Y from the
                 // shifted high word. The sign of negative coordinates is not kept.
-                pt.Y = iWParam >> 16;
+                pt.Y = iLParam >> 16;
                 if (bIsManagedMenu)
                 {
                     ((MenuPopup)c).m_bNeedActive = false;
