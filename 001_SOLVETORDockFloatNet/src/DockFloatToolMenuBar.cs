@@ -413,7 +413,7 @@ namespace SOLVETOR.DockFloatNet
                     {
                         Rectangle rcResult;
                         Size szNewDock;
-                        ToolBarDOCKSECTION pt;
+                        ToolBarDOCKSECTION pSection;
                         Point pos;
                         Rectangle rc;
 
@@ -427,7 +427,7 @@ namespace SOLVETOR.DockFloatNet
                         m_sizeNewDock = szNewDock;
                         // Assumes the bar sits in a valid section at m_iCurSecIndex of the current
                         // dock stack, with a ToolBarDOCKSECTION there.
-                        pt = (ToolBarDOCKSECTION)(m_pDockSite.m_ppDockStacks[m_btCurDockStyle].
+                        pSection = (ToolBarDOCKSECTION)(m_pDockSite.m_ppDockStacks[m_btCurDockStyle].
                                     m_DockSection.m_ppPtr[m_iCurSecIndex]);
 
                         m_bScreen = false;
@@ -436,7 +436,7 @@ namespace SOLVETOR.DockFloatNet
                         m_ptLeftTopPos = posTmp;
                         pos = posTmp;
                         rc = m_rcCurrentTrack;
-                        pt.Relayout(this, pos, ref rc);
+                        pSection.Relayout(this, pos, ref rc);
                         m_rcCurrentTrack = rc;
                         m_DFInternal.RelayoutDragLabel(0);
                         
