@@ -22,12 +22,12 @@ namespace SOLVETOR.DockFloatNet
 		{
             m_DFInternal = new CDFMenuInternal();
 		    m_DFInternal.m_DF = this;
-            MenuItemEx i = new MenuItemEx();
-            i.Text = "Menu1";
-            m_Menu.MenuItems.Add(i);
-            i = new MenuItemEx();            
-            i.Text = "Menu2";
-            m_Menu.MenuItems.Add(i);
+            MenuItemEx item = new MenuItemEx();
+            item.Text = "Menu1";
+            m_Menu.MenuItems.Add(item);
+            item = new MenuItemEx();            
+            item.Text = "Menu2";
+            m_Menu.MenuItems.Add(item);
 		    // Row height for the layout matches MENUHEIGHT, which Reposition also uses for row
 		    // spacing.
 		    m_pLayout.m_fButtonHeight = MENUHEIGHT;	
