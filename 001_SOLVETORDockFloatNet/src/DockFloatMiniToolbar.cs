@@ -146,7 +146,7 @@ namespace SOLVETOR.DockFloatNet
 		}
 		internal void GetButtonsInfo(ToolBar.ToolBarButtonCollection Buttons)
 		{
-			GetButtonsInfo((object)Buttons, true);
+			GetButtonsInfo(Buttons, true);
 		}
 		/// <summary>
 		/// buts is a ToolBarButtonCollection when bCollection is true, otherwise a ToolBarButton[]
@@ -182,7 +182,7 @@ namespace SOLVETOR.DockFloatNet
 			{
 				// Assume button style all same
 				if(bCollection)
-					pButton = (ToolBarButton)Buttons[i];
+					pButton = Buttons[i];
 				else
 					pButton = pButtons[i];
 				// Hidden buttons get no entry, so positions are laid end to end over visible
@@ -689,13 +689,13 @@ namespace SOLVETOR.DockFloatNet
 			}
 			else if( m_iScaleMode == 6 )
 			{
-				fOrignalx *= (float)(100);
-				fOrignaly *= (float)(100);
+				fOrignalx *= 100;
+				fOrignaly *= 100;
 			}
 			else if( m_iScaleMode == 7 )
 			{
-				fOrignalx *= (float)(1000);
-				fOrignaly *= (float)(1000);
+				fOrignalx *= 1000;
+				fOrignaly *= 1000;
 			}
 			pSize.Width = (int)(fOrignalx + 0.4);
 			pSize.Height = (int)(fOrignaly + 0.4);
