@@ -310,19 +310,19 @@ namespace SOLVETOR.DockFloatNet
 			{
 				bSearch = true;
 				Graphics g = m_Popup.CreateGraphics();
-				if((int)m.WParam == (int)Window32AndCst.VK_DOWN)
+				if((int)m.WParam == Window32AndCst.VK_DOWN)
 				{
 					this.OnKeyArrowDown(g);	
 				}
-				else if((int)m.WParam == (int)Window32AndCst.VK_UP)
+				else if((int)m.WParam == Window32AndCst.VK_UP)
 				{
 					this.OnKeyArrowUp(g);
 				}
-				else if((int)m.WParam == (int)Window32AndCst.VK_LEFT)
+				else if((int)m.WParam == Window32AndCst.VK_LEFT)
 				{
 					this.OnKeyArrowLeft(g);	
 				}
-				else if((int)m.WParam == (int)Window32AndCst.VK_RIGHT)
+				else if((int)m.WParam == Window32AndCst.VK_RIGHT)
 				{
 					this.OnKeyArrowRight(g);
 				}
@@ -704,7 +704,7 @@ namespace SOLVETOR.DockFloatNet
 			if(icurWidth <=0 || icurWidth >= iMaxWidth) return;
 			int breakcount = breakList.GetCount();
 			if(breakcount <= 0)  return ;
-			int idiff = (int)(iMaxWidth - icurWidth)/breakcount;
+			int idiff = (iMaxWidth - icurWidth)/breakcount;
 			int ilastIndx = iMaxWidth - icurWidth - (breakcount-1)*idiff;
 			int iPos = 0;
 			for(int i= 0 ; i < breakcount ; i++)
@@ -786,7 +786,7 @@ namespace SOLVETOR.DockFloatNet
 			else //regular  menu with text
 			{				
 				//use this to test the width of the text
-				Graphics g = ((Control)DockFrame.baseFrame.m_UserControl).CreateGraphics();
+				Graphics g = DockFrame.baseFrame.m_UserControl.CreateGraphics();
 				System.Drawing.SizeF size = g.MeasureString(Text,CBaseFrame.m_MenuFont);
 				sizeInfo.Width = (int)size.Width + MenuItemEx.HGAP*2;
 				sizeInfo.Height = (int)size.Height+ MenuItemEx.VGAP*2;
