@@ -68,7 +68,7 @@ namespace SOLVETOR.DockFloatNet
                 return;
 
             // m_UserControl must be a Form here, or the cast throws.
-            m_ExpandPopup = new ExpandPopup((Form)(object)m_dfCtrl.m_pDockSite.m_UserControl);
+            m_ExpandPopup = new ExpandPopup((Form)m_dfCtrl.m_pDockSite.m_UserControl);
 
             //Set Position of the expandpopup
             Rectangle rc = RectangleToScreen(ClientRectangle);
