@@ -713,8 +713,8 @@ namespace SOLVETOR.DockFloatNet
 			int iCount = m_ButtonsInfoList.GetCount();
 			ButtonsInfo pTemp;
 			int i;
-			if( iStyle==1 ||
-				iStyle==3 )
+			if( iStyle==DockFloatControl.IDW_DOCKBAR_TOP ||
+				iStyle==DockFloatControl.IDW_DOCKBAR_BOTTOM )
 			{
 				for( i=0; i<iCount; i++)
 				{
