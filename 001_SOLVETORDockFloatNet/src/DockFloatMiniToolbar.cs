@@ -711,15 +711,13 @@ namespace SOLVETOR.DockFloatNet
 			float fRealx, fRealy;
 			fRealx=fRealy=0.0f;
 			int iCount = m_ButtonsInfoList.GetCount();
-			ButtonsInfo pTemp;
 			int i;
 			if( iStyle==DockFloatControl.IDW_DOCKBAR_TOP ||
 				iStyle==DockFloatControl.IDW_DOCKBAR_BOTTOM )
 			{
 				for( i=0; i<iCount; i++)
 				{
-					pTemp = (ButtonsInfo)m_ButtonsInfoList.m_ppPtr[i];
-					fRealx += pTemp.fwidth;
+					fRealx += ((ButtonsInfo)m_ButtonsInfoList.m_ppPtr[i]).fwidth;
 				}
 				fRealy = m_fButtonHeight;
 				ConvertToPixel(fRealx, fRealy, ref pSize);
