@@ -188,8 +188,7 @@ namespace SOLVETOR.DockFloatNet
         /// </summary>
         private void ButtonClicked(Object o,ToolBarButtonClickEventArgs g)
         {
-            DockFloatControl dfctrl=m_pSec.FindDFCtrlFromButton(g.Button);
-            ((DockFloatToolBar)dfctrl).m_pToolBar.fireEvent(o,g);
+            ((DockFloatToolBar)m_pSec.FindDFCtrlFromButton(g.Button)).m_pToolBar.fireEvent(o,g);
         }
         protected override void OnMouseEnter(System.EventArgs e)
         {
@@ -213,9 +212,8 @@ namespace SOLVETOR.DockFloatNet
             {
                 Rectangle rc = ClientRectangle;
                 bool bCust = false;
-                DockFloatToolMenuBar pDFCtrl = m_dfCtrl;
         
-                if (m_dfCtrl != null && pDFCtrl.m_bHasPopup)
+                if (m_dfCtrl != null && m_dfCtrl.m_bHasPopup)
                 {
                     bCust = true;
                 }
