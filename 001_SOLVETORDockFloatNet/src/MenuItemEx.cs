@@ -464,8 +464,7 @@ namespace SOLVETOR.DockFloatNet
 						DockFloatToolMenuBar.m_KeyMouseFilter.m_FirstPopup = null;
 						if(mex.m_MdiItem == null)
 						{
-							EventArgs e = new EventArgs();
-							mex.OnClick(e);
+							mex.OnClick(new EventArgs());
 						}
 						else
 						{
@@ -515,9 +514,7 @@ namespace SOLVETOR.DockFloatNet
 		{
 			if(m_Popup != null)
 			{
-				Rectangle rc;
-				rc = m_Popup.Bounds;
-				if(rc.Contains(iX,iY))
+				if(m_Popup.Bounds.Contains(iX,iY))
 				{
 					return this;
 				}
