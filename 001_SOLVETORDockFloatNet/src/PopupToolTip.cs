@@ -417,8 +417,7 @@ namespace SOLVETOR.DockFloatNet
 			// Splits on "\n" only; a trailing empty part is dropped, so "a\nb\n" gives two lines.
 			for (int i = sTip.IndexOf("\n"); i >= 0; i = sTip.IndexOf("\n")) 
 			{
-				string str3 = sTip.Substring(0, i);
-				strs.Add(str3);
+				strs.Add(sTip.Substring(0, i));
 				sTip = sTip.Substring(i + 1, (sTip.Length - i) - 1);
 			}
 			if (sTip.Length > 0) 
