@@ -115,10 +115,9 @@ namespace SOLVETOR.DockFloatNet
             m_pSec = pSec;
             Rectangle rcScreen = CBaseFrame.m_rcWorkArea;
             int left,top;
-            int iRightAdj = 100;
-            int iLeftAdj = 200;
-            // Despite the names, iLeftAdj ends up as the popup's Y and iRightAdj as its X. Docked
-            // top or bottom, top is the room above the button and left is the room below it.
+            int iPopupX = 100;
+            int iPopupY = 200;
+            // Docked top or bottom, top is the room above the button and left is the room below it.
             if (m_dfCtrl.DockTopBottom(m_dfCtrl.m_btCurDockStyle))     //The popupwin position should be different if the dockbar is left/right or top/bottom
             {
                 
@@ -130,22 +129,22 @@ namespace SOLVETOR.DockFloatNet
                 // top, give Y 61.
                 if(m_dfCtrl.m_btCurDockStyle == DockFloatControl.IDW_DOCKBAR_TOP)
                     if(left >= newsize.Height )
-                        iLeftAdj = rcThis.Bottom - offset;
+                        iPopupY = rcThis.Bottom - offset;
                     else
-                        iLeftAdj= rcThis.Top - newsize.Height + offset ;
+                        iPopupY= rcThis.Top - newsize.Height + offset ;
                 else
                     if(top >= newsize.Height)
-                        iLeftAdj = rcThis.Top - newsize.Height+offset;
+                        iPopupY = rcThis.Top - newsize.Height+offset;
                     else
-                        iLeftAdj = rcThis.Bottom - offset;
+                        iPopupY = rcThis.Bottom - offset;
 
                 // Centres the popup on the arrow area, then keeps it inside the work area: Right
                 // 500, width 120 and HW 14 give X 433.
-                iRightAdj = rcThis.Right - (newsize.Width - DockFloatToolMenuBar.m_iRealButtonHW) / 2 - DockFloatToolMenuBar.m_iRealButtonHW;			
-                if(iRightAdj < rcScreen.Left)
-                        iRightAdj=rcScreen.Left;
-                else if(iRightAdj + newsize.Width> rcScreen.Left+rcScreen.Width)
-                        iRightAdj=rcScreen.Left+rcScreen.Width-newsize.Width;
+                iPopupX = rcThis.Right - (newsize.Width - DockFloatToolMenuBar.m_iRealButtonHW) / 2 - DockFloatToolMenuBar.m_iRealButtonHW;			
+                if(iPopupX < rcScreen.Left)
+                        iPopupX=rcScreen.Left;
+                else if(iPopupX + newsize.Width> rcScreen.Left+rcScreen.Width)
+                        iPopupX=rcScreen.Left+rcScreen.Width-newsize.Width;
 
             }
             else
@@ -157,24 +156,24 @@ namespace SOLVETOR.DockFloatNet
 
                 if(m_dfCtrl.m_btCurDockStyle==DockFloatControl.IDW_DOCKBAR_LEFT)
                     if(top >= newsize.Width)
-                        iRightAdj = rcThis.Right - offset;
+                        iPopupX = rcThis.Right - offset;
                     else
-                        iRightAdj = rcThis.Left - newsize.Width+offset ;
+                        iPopupX = rcThis.Left - newsize.Width+offset ;
                 else
                     if(left >= newsize.Width)
-                        iRightAdj = rcThis.Left - newsize.Width + offset;
+                        iPopupX = rcThis.Left - newsize.Width + offset;
                     else 
-                        iRightAdj = rcThis.Right-offset;
+                        iPopupX = rcThis.Right-offset;
                     
-                iLeftAdj = rcThis.Bottom - (newsize.Height - DockFloatToolMenuBar.m_iRealButtonHW) / 2 - DockFloatToolMenuBar.m_iRealButtonHW;					
-                if(iLeftAdj < rcScreen.Top)
-                        iLeftAdj=rcScreen.Top;
-                else if(iLeftAdj + newsize.Height > rcScreen.Top+rcScreen.Height)
-                        iLeftAdj=rcScreen.Top+rcScreen.Height-newsize.Height;
+                iPopupY = rcThis.Bottom - (newsize.Height - DockFloatToolMenuBar.m_iRealButtonHW) / 2 - DockFloatToolMenuBar.m_iRealButtonHW;					
+                if(iPopupY < rcScreen.Top)
+                        iPopupY=rcScreen.Top;
+                else if(iPopupY + newsize.Height > rcScreen.Top+rcScreen.Height)
+                        iPopupY=rcScreen.Top+rcScreen.Height-newsize.Height;
             }
 
-            rc.X = iRightAdj;
-            rc.Y = iLeftAdj;
+            rc.X = iPopupX;
+            rc.Y = iPopupY;
 
             m_ExpandPopup.ShowIt(rc, newsize, m_dfCtrl.m_btCurDockStyle);
             rc.X = pToolBar.ButtonSize.Height;
