@@ -248,12 +248,12 @@ namespace SOLVETOR.DockFloatNet
                     pt.X = rc.Right - DockFloatToolMenuBar.m_iRealButtonHW / 2;
                     // The arrow is lifted by 12% of the height, and not at all at 18 pixels or
                     // less. A height of 25 gives 3, so the tip sits 6 above the bottom.
-                    int htEachItem=12*rc.Height/100;
-                    pt.Y = rc.Bottom - 3 - htEachItem;
+                    int iArrowLift=12*rc.Height/100;
+                    pt.Y = rc.Bottom - 3 - iArrowLift;
                     if(rc.Height<=18)
                     {
-                        htEachItem=0;
-                        pt.Y = rc.Bottom - 2 - htEachItem;
+                        iArrowLift=0;
+                        pt.Y = rc.Bottom - 2 - iArrowLift;
                     }
                     // pts[0] and pts[1] form a 7-pixel base 4 above the tip pt, so the arrow
                     // points down. The other branch points it left.
