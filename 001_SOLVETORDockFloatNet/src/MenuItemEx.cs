@@ -702,14 +702,14 @@ namespace SOLVETOR.DockFloatNet
 			int breakcount = breakList.GetCount();
 			if(breakcount <= 0)  return ;
 			int idiff = (iMaxWidth - icurWidth)/breakcount;
-			int ilastIndx = iMaxWidth - icurWidth - (breakcount-1)*idiff;
+			int ilastDiff = iMaxWidth - icurWidth - (breakcount-1)*idiff;
 			int iPos = 0;
 			for(int i= 0 ; i < breakcount ; i++)
 			{
 				CArrayPtr groupList = (CArrayPtr)breakList.m_ppPtr[i];
 				if(i == breakcount - 1)
 				{
-					idiff = ilastIndx;
+					idiff = ilastDiff;
 				}
 				MenuItemEx item;
 				int length = groupList.GetCount();
