@@ -96,12 +96,12 @@ namespace SOLVETOR.DockFloatNet
 				// location, which holds with no border.
 				ptScreen.X = ptScreen.X + Location.X;
 				ptScreen.Y = ptScreen.Y + Location.Y;
-				int delta, delta1, delta2;
+				int delta, deltaY, iNewSize;
 				if( m_iDirection == WEST || m_iDirection == WESTNORTH || m_iDirection == WESTSOUTH )
 				{
 					delta = ptScreen.X - rc.X;
-					delta2= rc.Width - delta;
-					if( delta2 < m_iMiniWidth )
+					iNewSize= rc.Width - delta;
+					if( iNewSize < m_iMiniWidth )
 					{
 						// When a west drag would go below the minimum, the right edge stays fixed
 						// and the width is held at m_iMiniWidth.
@@ -121,9 +121,9 @@ namespace SOLVETOR.DockFloatNet
 				}
 				if( m_iDirection == NORTH ||  m_iDirection == EASTNORTH || m_iDirection == WESTNORTH )
 				{
-					delta1 = ptScreen.Y - rc.Y;
-					delta2= rc.Height - delta1;
-					if( delta2 < m_iMiniHeight )
+					deltaY = ptScreen.Y - rc.Y;
+					iNewSize= rc.Height - deltaY;
+					if( iNewSize < m_iMiniHeight )
 					{
 						rc.Y = rc.Y + rc.Height - m_iMiniHeight;
 						rc.Height = m_iMiniHeight;
@@ -131,14 +131,14 @@ namespace SOLVETOR.DockFloatNet
 					else
 					{
 						rc.Y = ptScreen.Y;
-						rc.Height -= delta1;
+						rc.Height -= deltaY;
 					}
 
 				}
 				else if( m_iDirection == SOUTH || m_iDirection == EASTSOUTH || m_iDirection == WESTSOUTH )
 				{
-					delta1 = ptScreen.Y - rc.Bottom;
-					rc.Height += delta1;
+					deltaY = ptScreen.Y - rc.Bottom;
+					rc.Height += deltaY;
 				}
 				if( rc.Width < m_iMiniWidth ) rc.Width = m_iMiniWidth;
 				if( rc.Height < m_iMiniHeight ) rc.Height= m_iMiniHeight;
