@@ -100,7 +100,7 @@ namespace SOLVETOR.DockFloatNet
 		}
 		public int GetCount()
 		{
-			return (int)m_iCount;
+			return m_iCount;
 		}
 	}
 }

@@ -193,13 +193,13 @@ namespace SOLVETOR.DockFloatNet
                 || m_btDockStyle == DockFloatControl.IDW_DOCKBAR_RIGHT)
             {
 
-                btMin = (byte)DockFloatControl.IDW_DOCKBAR_TOP;
+                btMin = DockFloatControl.IDW_DOCKBAR_TOP;
                 left = thumbrect.Top;
                 right = thumbrect.Bottom;
             }
             else
             {
-                btMin = (byte)DockFloatControl.IDW_DOCKBAR_LEFT;
+                btMin = DockFloatControl.IDW_DOCKBAR_LEFT;
                 left = thumbrect.Left;
                 right = thumbrect.Right;
             }
@@ -247,7 +247,7 @@ namespace SOLVETOR.DockFloatNet
                 
                 m_pDockFrame.ShrinkSecs(btMin,left,right);		//at left/right edge adjust secs
                 // btMin + 2 is taken as the opposite edge's style.
-                m_pDockFrame.ShrinkSecs((byte)((int)btMin+2),left,right);		//at bot/right edge adjust secs
+                m_pDockFrame.ShrinkSecs((byte)(btMin+2),left,right);		//at bot/right edge adjust secs
               
                 m_pDockFrame.AdjustLeftOver();                  // Adjust the remaining sections in the LASDSTACK
                 // to come up to the proper edge
@@ -273,13 +273,13 @@ namespace SOLVETOR.DockFloatNet
                     // their combined height is kept: minor 100, major Y 200 H 150 and bias 20 give
                     // minor 120, major Y 220 H 130.
                     pRCMinor.Height += iBiasMove;
-                    m_pDockFrame.ShrinkBlock(pRC, pRCMinor, (byte)(Window32AndCst.TOP_MOVE));
+                    m_pDockFrame.ShrinkBlock(pRC, pRCMinor, Window32AndCst.TOP_MOVE);
                     // pos grows upward/downward, so iBiasMove just adds/subtracts in the correct
                     // direction automatically
                 
                     pRCMajor.Y += iBiasMove;
                     pRCMajor.Height -= iBiasMove;
-                    m_pDockFrame.ShrinkBlock(pMajor, pRCMajor, (byte)Window32AndCst.TOP_MOVE);
+                    m_pDockFrame.ShrinkBlock(pMajor, pRCMajor, Window32AndCst.TOP_MOVE);
 
                     // fratio keeps the minor/major ratio (120/130, about 0.92, above). 999 marks a
                     // major collapsed to zero size and avoids dividing by zero.
@@ -294,8 +294,8 @@ namespace SOLVETOR.DockFloatNet
                     pRCMajor.X += iBiasMove;                   
                     pRCMajor.Width -= iBiasMove;
 
-                    m_pDockFrame.ShrinkBlock(pRC, pRCMinor, (byte)(Window32AndCst.LEFT_MOVE));
-                    m_pDockFrame.ShrinkBlock(pMajor, pRCMajor, (byte)(Window32AndCst.LEFT_MOVE));                
+                    m_pDockFrame.ShrinkBlock(pRC, pRCMinor, Window32AndCst.LEFT_MOVE);
+                    m_pDockFrame.ShrinkBlock(pMajor, pRCMajor, Window32AndCst.LEFT_MOVE);                
                                      
                     if(pRCMajor.Left == pRCMajor.Right)
                         m_pDockBlock.fratio=999;

@@ -48,7 +48,7 @@ namespace SOLVETOR.DockFloatNet
 		{
 			// Shows the window with SW_SHOWNOACTIVATE, so the pop-up appears without stealing
 			// focus the way Form.Show would.
-			Window32AndCst.ShowWindow(((System.IntPtr)base.Handle).ToInt32(), Window32AndCst.SW_SHOWNOACTIVATE);
+			Window32AndCst.ShowWindow(base.Handle.ToInt32(), Window32AndCst.SW_SHOWNOACTIVATE);
 		}
 		private void InitializeComponent()
 		{
