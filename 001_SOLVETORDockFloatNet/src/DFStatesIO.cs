@@ -14,8 +14,7 @@ namespace SOLVETOR.DockFloatNet
         }
         public virtual DFStatesIO CreateChild(String sKeyName)
         {
-            DFStatesIO pNewKey = null;
-            return pNewKey;
+            return null;
         }
         public virtual void RemoveChild(String sChildKeyName)
         {

@@ -110,16 +110,14 @@ namespace SOLVETOR.DockFloatNet
                 {
                     // The line is "key value " with a trailing space, for example "Width 120 ",
                     // which Trim removes on read.
-                    string sLine = sKey + " " + iValue + " ";
-                    m_Writer.Write(sLine);
+                    m_Writer.Write(sKey + " " + iValue + " ");
                     m_Writer.WriteLine();
                     return true;
                 }
 
                 public override bool Save(DFStatesIO pParent, string sKey, string sValue)
                 {
-                    string sLine = sKey + " " + sValue + " ";
-                    m_Writer.Write(sLine);
+                    m_Writer.Write(sKey + " " + sValue + " ");
                     m_Writer.WriteLine();
                     return true;
                 }

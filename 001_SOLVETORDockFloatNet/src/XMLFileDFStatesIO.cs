@@ -49,9 +49,7 @@ namespace SOLVETOR.DockFloatNet
                             }
                             return false;
                         } else {
-                            XmlDeclaration xmldecl;
-                            xmldecl = m_Doc.CreateXmlDeclaration("1.0",null,null);
-                            m_Doc.AppendChild(xmldecl);
+                            m_Doc.AppendChild(m_Doc.CreateXmlDeclaration("1.0",null,null));
                             XmlElement xmlelem;
                             xmlelem = m_Doc.CreateElement("EvviBex_DockFloatNetLayout");
                             m_Doc.AppendChild(xmlelem);
