@@ -144,7 +144,7 @@ namespace SOLVETOR.DockFloatNet
 				Icon icon = pPos.m_pBar.m_Icon;
 				if(icon != null)
 				{
-					e.Graphics.DrawIcon(icon,new Rectangle(iTextX,iTextY,16,16));
+					e.Graphics.DrawIcon(icon,new Rectangle(iTextX,iTextY,Window32AndCst.ICONSIZE,Window32AndCst.ICONSIZE));
 				}
 			}
 			if(m_penBorder != null)
