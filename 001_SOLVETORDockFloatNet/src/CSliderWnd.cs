@@ -260,11 +260,11 @@ namespace SOLVETOR.DockFloatNet
                 //adjust each section's position using ShrinkBlock, we give the ratio between the
                 //major and minor bars so they can adjust each other after we resize frames.
 
-                CDockBlock pRC;
+                CDockBlock pMinor;
                 Rectangle pRCMajor = new Rectangle();
                 Rectangle pRCMinor = new Rectangle();
 	
-                m_pDockBlock.FindBlockOrder(m_pDockFrame,out pRC,out pMajor,ref pRCMinor,ref pRCMajor);
+                m_pDockBlock.FindBlockOrder(m_pDockFrame,out pMinor,out pMajor,ref pRCMinor,ref pRCMajor);
 
                 if(m_btDockStyle == DockFloatControl.IDW_DOCKBAR_TOP
                     ||m_btDockStyle == DockFloatControl.IDW_DOCKBAR_BOTTOM)
@@ -273,7 +273,7 @@ namespace SOLVETOR.DockFloatNet
                     // their combined height is kept: minor 100, major Y 200 H 150 and bias 20 give
                     // minor 120, major Y 220 H 130.
                     pRCMinor.Height += iBiasMove;
-                    m_pDockFrame.ShrinkBlock(pRC, pRCMinor, Window32AndCst.TOP_MOVE);
+                    m_pDockFrame.ShrinkBlock(pMinor, pRCMinor, Window32AndCst.TOP_MOVE);
                     // pos grows upward/downward, so iBiasMove just adds/subtracts in the correct
                     // direction automatically
                 
@@ -294,7 +294,7 @@ namespace SOLVETOR.DockFloatNet
                     pRCMajor.X += iBiasMove;                   
                     pRCMajor.Width -= iBiasMove;
 
-                    m_pDockFrame.ShrinkBlock(pRC, pRCMinor, Window32AndCst.LEFT_MOVE);
+                    m_pDockFrame.ShrinkBlock(pMinor, pRCMinor, Window32AndCst.LEFT_MOVE);
                     m_pDockFrame.ShrinkBlock(pMajor, pRCMajor, Window32AndCst.LEFT_MOVE);                
                                      
                     if(pRCMajor.Left == pRCMajor.Right)
