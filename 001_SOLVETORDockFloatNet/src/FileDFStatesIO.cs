@@ -144,14 +144,14 @@ namespace SOLVETOR.DockFloatNet
                         return -1;
                     }
 
-                    String s1 = sLine.Substring(0,iIdx);
-                    String s2 = sLine.Substring(iIdx+1,sLine.Length-iIdx-1);
+                    String sLineKey = sLine.Substring(0,iIdx);
+                    String sLineValue = sLine.Substring(iIdx+1,sLine.Length-iIdx-1);
 
-                    if( s1.CompareTo(sKey) != 0 ) {
+                    if( sLineKey.CompareTo(sKey) != 0 ) {
                         return -1;
                     }
 
-                    iVal = int.Parse(s2);
+                    iVal = int.Parse(sLineValue);
                     return 0;
                 }
 
@@ -171,14 +171,14 @@ namespace SOLVETOR.DockFloatNet
                         return 0;
                     }
 
-                    String s1 = sLine.Substring(0,iIdx);
-                    String s2 = sLine.Substring(iIdx+1,sLine.Length-iIdx-1);
+                    String sLineKey = sLine.Substring(0,iIdx);
+                    String sLineValue = sLine.Substring(iIdx+1,sLine.Length-iIdx-1);
 
-                    if( s1.CompareTo(sKey) != 0 ) {
+                    if( sLineKey.CompareTo(sKey) != 0 ) {
                         return -1;
                     }
 
-                    sVal   = string.Copy(s2);
+                    sVal   = string.Copy(sLineValue);
 
                     return 0;
                 }
