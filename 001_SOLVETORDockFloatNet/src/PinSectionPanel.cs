@@ -23,10 +23,10 @@ namespace SOLVETOR.DockFloatNet
 
 		protected override void OnPaint(PaintEventArgs e)
 		{
-			int		Dock;
+			int		iDockStyle;
 			int		count;
 
-			Dock	= m_pPinSection.m_pSliderWnd.m_btDockStyle;
+			iDockStyle	= m_pPinSection.m_pSliderWnd.m_btDockStyle;
 			count	= m_pPinSection.m_PinBarList.GetCount();
 
 			CTabPosText		pPos;
@@ -50,12 +50,12 @@ namespace SOLVETOR.DockFloatNet
 				CBaseFrame.GetTextSize(this,CBaseFrame.m_MenuFont,pPos.m_sText,ref size);
 				// Top and bottom tabs run along X from m_iBegin to m_iEnd; left and right tabs run
 				// along Y.
-				if(Dock == DockFloatControl.IDW_DOCKBAR_TOP || Dock == DockFloatControl.IDW_DOCKBAR_BOTTOM)
+				if(iDockStyle == DockFloatControl.IDW_DOCKBAR_TOP || iDockStyle == DockFloatControl.IDW_DOCKBAR_BOTTOM)
 				{
 					rc.X		= pPos.m_iBegin;
 					rc.Width		= pPos.m_iEnd - rc.X;		
 
-					if(Dock == DockFloatControl.IDW_DOCKBAR_TOP)
+					if(iDockStyle == DockFloatControl.IDW_DOCKBAR_TOP)
 					{
 						rc.Y			= 0;
 						// Top tabs leave 3 pixels at the bottom and draw an open box with no top
@@ -95,7 +95,7 @@ namespace SOLVETOR.DockFloatNet
 					GraphicsState	gs;
 					rc.Y		= pPos.m_iBegin;
 					rc.Height	= pPos.m_iEnd - rc.Y;
-					if(Dock == DockFloatControl.IDW_DOCKBAR_LEFT)
+					if(iDockStyle == DockFloatControl.IDW_DOCKBAR_LEFT)
 					{
 						rc.X			= 0;
 						rc.Width		= rcClient.Right - 3  -rc.X;
