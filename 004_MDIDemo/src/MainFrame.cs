@@ -524,12 +524,12 @@ namespace MDIDemo
 			tb.Buttons.Add("");
 			tb.Buttons[3].Visible = false;
 			// assign an image index to each button
-			(tb as ToolBar).Buttons[0].ImageIndex = 0; 
-			(tb as ToolBar).Buttons[1].ImageIndex = 1;
-			(tb as ToolBar).Buttons[2].ImageIndex = 2; 
-			(tb as ToolBar).Buttons[3].ImageIndex = 3;
-			(tb as ToolBar).ImageList = il2;
-			(tb as ToolBar).TextAlign = ToolBarTextAlign.Right;
+			tb.Buttons[0].ImageIndex = 0; 
+			tb.Buttons[1].ImageIndex = 1;
+			tb.Buttons[2].ImageIndex = 2; 
+			tb.Buttons[3].ImageIndex = 3;
+			tb.ImageList = il2;
+			tb.TextAlign = ToolBarTextAlign.Right;
 			il2.ImageSize = new Size( 32 , 32 );
 			//Add some standard Windows Buttons into Toolbar
 			Button btn = new Button();
@@ -553,21 +553,21 @@ namespace MDIDemo
 
 			//Add images from a bitmap
 			imageList1.Images.Add(
-				(Image)(new Bitmap(
-				typeof( MDIDemo.MainFrame ),"PAINT.BMP")));
+				new Bitmap(
+				typeof( MDIDemo.MainFrame ),"PAINT.BMP"));
 			imageList1.Images.Add(
-				(Image)(new Bitmap(
-				typeof( MDIDemo.MainFrame ),"COPY.BMP"))); 			
+				new Bitmap(
+				typeof( MDIDemo.MainFrame ),"COPY.BMP")); 			
 			imageList1.TransparentColor = Color.Cyan;
 			imageList1.Images.Add(
-				(Image)(new Bitmap(
-				typeof( MDIDemo.MainFrame ),"CUT.BMP")));
+				new Bitmap(
+				typeof( MDIDemo.MainFrame ),"CUT.BMP"));
 			imageList1.Images.Add(
-				(Image)(new Bitmap(
-				typeof( MDIDemo.MainFrame ),"HELP.BMP")));
+				new Bitmap(
+				typeof( MDIDemo.MainFrame ),"HELP.BMP"));
 			imageList1.Images.Add(
-				(Image)(new Bitmap(
-				typeof( MDIDemo.MainFrame ),"OPEN.BMP"))); 
+				new Bitmap(
+				typeof( MDIDemo.MainFrame ),"OPEN.BMP")); 
 			// create a toolbar and its buttons
 			SOLVETOR.DockFloatNet.ToolBarEx tb = new SOLVETOR.DockFloatNet.ToolBarEx(); 
 			tb.Buttons.Add(""); 
