@@ -507,17 +507,15 @@ Partial Public Class MainFrame
         ' Index 3 is the RECYFULL.ICO button, which is hidden when ToolBar1 is created. The two
         ' ToolBarTest menus toggle only this button.
         Me.m_DFBar1.ToolBar.Buttons(3).Visible = False
-        ' m_DFBar1 is declared as DockFloatToolBar, and Relayout is reached only through a cast to
-        ' DockFloatToolMenuBar. If the object is not of that type, CType throws
-        ' InvalidCastException. Relayout runs after the visibility change so the bar is laid out
-        ' for the new set of visible buttons.
-        CType(Me.m_DFBar1, DockFloatToolMenuBar).Relayout()
+        ' Relayout runs after the visibility change so the bar is laid out for the new set of
+        ' visible buttons.
+        Me.m_DFBar1.Relayout()
     End Sub
 
     Private Sub showButtonMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles showButtonMenu.Click
 
         Me.m_DFBar1.ToolBar.Buttons(3).Visible = True
-        CType(Me.m_DFBar1, DockFloatToolMenuBar).Relayout()
+        Me.m_DFBar1.Relayout()
 
     End Sub
 End Class
