@@ -266,7 +266,7 @@ namespace DockFloatTests
 		/// </summary>
 		private static void DragByPointer(DockFloatToolBar bar, Point target)
 		{
-			Form f = (Form)bar.m_DragLabel.FindForm();
+			Form f = bar.m_DragLabel.FindForm();
 			// Setting Cursor.Position also makes up a move of Mono's own, in the coordinates of the
 			// window under the pointer; a move asked of the frame's window makes up none.
 			MethodInfo warp = typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("SetCursorPos", BindingFlags.Static | BindingFlags.NonPublic);

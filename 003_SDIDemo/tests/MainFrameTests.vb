@@ -52,7 +52,7 @@ Public Class MainFrameTests
         Assert.True(browser.Visible AndAlso item.Checked)
 
         Dim label As Control = browser.Controls(browser.Controls.Count - 1)
-        Dim close As Rectangle = CType(Gui.Field(label, "m_rcClose"), Rectangle)
+        Dim close As Rectangle = Gui.Field(label, "m_rcClose")
         Gui.Mouse(label, "OnMouseDown", close.X + 2, close.Y + 2)
         Gui.Mouse(label, "OnMouseUp", close.X + 2, close.Y + 2)
         Assert.False(browser.Visible)
