@@ -232,26 +232,21 @@ namespace MDIDemo
 
 			//Project workspace
 			m_DFProject = new SOLVETOR.DockFloatNet.DockFloatControl();
-			TreeView tv = new TreeView();
-			m_DFProject.DockFloatContent = tv;
-			Icon ic = new Icon( typeof(MainFrame) , "project.ico" );
-			m_DFProject.Icon = ic;
+			m_DFProject.DockFloatContent = new TreeView();
+			m_DFProject.Icon = new Icon( typeof(MainFrame) , "project.ico" );
 
 			//Browse
 			m_DFBrowser = new SOLVETOR.DockFloatNet.DockFloatControl();
-			ListView lv = new ListView();
-			m_DFBrowser.DockFloatContent = lv;            
+			m_DFBrowser.DockFloatContent = new ListView();            
 			//Debug output
 			m_DFDebug = new SOLVETOR.DockFloatNet.DockFloatControl();
-			Icon ic2 = new Icon( typeof(MainFrame) , "Debug.ico" );
-			m_DFDebug.Icon = ic2;
+			m_DFDebug.Icon = new Icon( typeof(MainFrame) , "Debug.ico" );
 			TextBox tb = new TextBox();
 			tb.Multiline = true;
 			m_DFDebug.DockFloatContent = tb;
 			//Property
 			m_DFProperty = new SOLVETOR.DockFloatNet.DockFloatControl();
-			ListView lv2 = new ListView();
-			m_DFProperty.DockFloatContent = lv2;
+			m_DFProperty.DockFloatContent = new ListView();
 			//My Testing
 			m_DFTesting = new SOLVETOR.DockFloatNet.DockFloatControl();
 			UserControlASContent as1 = new UserControlASContent();				
@@ -261,14 +256,12 @@ namespace MDIDemo
 
 			//Watch
 			m_DFWatch = new SOLVETOR.DockFloatNet.DockFloatControl();
-			TreeView tv2 = new TreeView();
-			m_DFWatch.DockFloatContent = tv2;
+			m_DFWatch.DockFloatContent = new TreeView();
 
 			
 			//Code review
 			m_DFCode = new SOLVETOR.DockFloatNet.DockFloatControl();
-			ListView lv3 = new ListView();
-			m_DFCode.DockFloatContent = lv3;
+			m_DFCode.DockFloatContent = new ListView();
 
 
 			//event handlers

@@ -39,8 +39,7 @@ namespace SDIDemo
 
 			// The client tree view is created after InitializeComponent so the menu is already
 			// attached to the frame.
-			Control c = new TreeView();
-			Client = c;
+			Client = new TreeView();
 		}
 
 		protected override void Dispose( bool disposing )
@@ -249,8 +248,7 @@ namespace SDIDemo
 			m_DFDebug.SetInitialLayout();
 			// Loads an embedded resource named "Debug.ICO" in this type's namespace; the
 			// constructor throws if it is not embedded under that name.
-			Icon i1 = new Icon(this.GetType(), "Debug.ICO");
-			m_DFDebug.Icon = i1;
+			m_DFDebug.Icon = new Icon(this.GetType(), "Debug.ICO");
 
 			m_DFWatch = new DockFloatControl();
 			m_DFWatch.Hidden  += new System.EventHandler(this.OnWatchHidden);
@@ -260,8 +258,7 @@ namespace SDIDemo
 			m_DFWatch.Token = "WatchWin";
 			m_DFWatch.DockFloatStyle = DockFloat.Dock_Right;
 			m_DFWatch.SetInitialLayout();
-			Icon i2 = new Icon(this.GetType(), "Watch.ICO");
-			m_DFWatch.Icon = i2;
+			m_DFWatch.Icon = new Icon(this.GetType(), "Watch.ICO");
 
 			m_DFBrowser = new DockFloatControl();
 			m_DFBrowser.Hidden  += new System.EventHandler(this.OnBrowserHidden);
@@ -271,8 +268,7 @@ namespace SDIDemo
 			m_DFBrowser.Token = "BrowserWin";
 			m_DFBrowser.DockFloatStyle = DockFloat.Dock_Bottom;
 			m_DFBrowser.SetInitialLayout();
-			Icon i3 = new Icon(this.GetType(), "Browser.ICO");
-			m_DFBrowser.Icon = i3;
+			m_DFBrowser.Icon = new Icon(this.GetType(), "Browser.ICO");
 		}
 
 		private void menuDebug_Click(object sender, System.EventArgs e)
