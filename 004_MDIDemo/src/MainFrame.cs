@@ -249,10 +249,10 @@ namespace MDIDemo
 			m_DFProperty.DockFloatContent = new ListView();
 			//My Testing
 			m_DFTesting = new SOLVETOR.DockFloatNet.DockFloatControl();
-			UserControlASContent as1 = new UserControlASContent();				
-			as1.Visible = true;
-			m_DFTesting.DockFloatContent = as1;
-			as1.SetMyDF( m_DFTesting );	
+			UserControlASContent content = new UserControlASContent();				
+			content.Visible = true;
+			m_DFTesting.DockFloatContent = content;
+			content.SetMyDF( m_DFTesting );	
 
 			//Watch
 			m_DFWatch = new SOLVETOR.DockFloatNet.DockFloatControl();
@@ -500,14 +500,14 @@ namespace MDIDemo
 
 		private void CreateToolBar1()
 		{
-			ImageList il2=new ImageList(); 
-			il2.Images.Add(new Icon(typeof( MDIDemo.MainFrame ),
+			ImageList imageList=new ImageList(); 
+			imageList.Images.Add(new Icon(typeof( MDIDemo.MainFrame ),
 				"NETHOOD.ICO"));	
-			il2.Images.Add(new Icon(typeof( MDIDemo.MainFrame ),
+			imageList.Images.Add(new Icon(typeof( MDIDemo.MainFrame ),
 				"OPENFOLD.ICO")); 
-			il2.Images.Add(new Icon(typeof( MDIDemo.MainFrame ),
+			imageList.Images.Add(new Icon(typeof( MDIDemo.MainFrame ),
 				"PRINTFLD.ICO"));
-			il2.Images.Add(new Icon(typeof( MDIDemo.MainFrame ),
+			imageList.Images.Add(new Icon(typeof( MDIDemo.MainFrame ),
 				"RECYFULL.ICO")); 
 			// create a toolbar and its buttons
 			SOLVETOR.DockFloatNet.ToolBarEx tb = new SOLVETOR.DockFloatNet.ToolBarEx(); 
@@ -521,9 +521,9 @@ namespace MDIDemo
 			tb.Buttons[1].ImageIndex = 1;
 			tb.Buttons[2].ImageIndex = 2; 
 			tb.Buttons[3].ImageIndex = 3;
-			tb.ImageList = il2;
+			tb.ImageList = imageList;
 			tb.TextAlign = ToolBarTextAlign.Right;
-			il2.ImageSize = new Size( 32 , 32 );
+			imageList.ImageSize = new Size( 32 , 32 );
 			//Add some standard Windows Buttons into Toolbar
 			Button btn = new Button();
 			btn.Text = "Button Control";
