@@ -399,7 +399,7 @@ namespace DockFloatTests
 				f.Debug.ReFloat();
 				Control text = f.Debug.DockFloatContent;
 				text.Focus();
-				foreach(int key in new int[] { 17, (int)Keys.D })
+				foreach(int key in new int[] { (int)Keys.ControlKey, (int)Keys.D })
 				{
 					Message down = Message.Create(text.Handle, Window32AndCst.WM_KEYDOWN, (IntPtr)key, IntPtr.Zero);
 					Assert.Equal(key == (int)Keys.D, CBaseFrame.m_Filter.PreFilterMessage(ref down));
